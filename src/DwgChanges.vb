@@ -1,11 +1,11 @@
-Imports TORTERIO.TORTERIO2DEngine.TORTERIODocuments
-Imports TORTERIO.TORTERIO2DEngine.TORTERIOGraphObjects
-Imports TORTERIO.XMLStructure
-Imports TORTERIO.XMLStructure.XMLDocument
+Imports ISH.ISH2DEngine.ISHDocuments
+Imports ISH.ISH2DEngine.ISHGraphObjects
+Imports ISH.XMLStructure
+Imports ISH.XMLStructure.XMLDocument
 Imports System.Windows.Forms
-Imports TORTERIO.PlugInLib
+Imports ISH.PlugInLib
 Imports WeifenLuo.WinFormsUI.Docking
-Imports TORTERIO.TORTERIOCollections
+Imports ISH.ISHCollections
 
 #Region "ENUMS / DELEGATES / EVENTARGS"
 #End Region
@@ -86,7 +86,7 @@ Public Class DwgChanges
 
     End Sub
 
-    Public Sub SelectedGraphElementsChanged(Elements As TORTERIOHashArrayList) Implements IPlugIn.SelectedGraphElementsChanged
+    Public Sub SelectedGraphElementsChanged(Elements As ISHHashArrayList) Implements IPlugIn.SelectedGraphElementsChanged
 
     End Sub
 
@@ -98,7 +98,7 @@ Public Class DwgChanges
     End Function
 
 
-    Public Sub UpgradeTypeDescriptorBeforSelect(SelectedObject As TORTERIOTypeDescriptor) Implements IPlugIn.UpgradeTypeDescriptorBeforSelect
+    Public Sub UpgradeTypeDescriptorBeforSelect(SelectedObject As ISHTypeDescriptor) Implements IPlugIn.UpgradeTypeDescriptorBeforSelect
 
     End Sub
 
@@ -106,7 +106,7 @@ Public Class DwgChanges
 
     End Sub
 
-    Public Sub UpgradeElementProperties(BaseElement As ISHGBase, Values As TORTERIOTypeDescriptor) Implements IPlugIn.UpgradeElementProperties
+    Public Sub UpgradeElementProperties(BaseElement As ISHGBase, Values As ISHTypeDescriptor) Implements IPlugIn.UpgradeElementProperties
 
     End Sub
 End Class

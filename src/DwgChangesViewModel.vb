@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports TORTERIO.XMLStructure
+Imports ISH.XMLStructure
 Imports Microsoft.Practices.Prism.Commands
 
 #Region "ENUMS / DELEGATES / EVENTARGS"
@@ -96,14 +96,14 @@ Public Class DwgChangesViewModel
     Sub New()
     End Sub
 
-    Sub New(ds As TORTERIODataSource)
+    Sub New(ds As ISHDataSource)
         ' m_ds must be set before LoadPlanUebernahme, which reads it.
         MyClass.New
         m_ds = ds
         LoadPlanUebernahme
     End Sub
 
-    Protected m_ds As TORTERIODataSource
+    Protected m_ds As ISHDataSource
 
 #Region "Functions"
     ''' <summary>
@@ -142,7 +142,7 @@ Public Class DwgChangesViewModel
     End Function
 
     Private Sub LoadPlanUebernahme()
-        Dim dt As DataTable = TORTERIO.BLL.FMDwgChange.SelectPlanUebernahme(m_ds)
+        Dim dt As DataTable = ISH.BLL.FMDwgChange.SelectPlanUebernahme(m_ds)
         If dt IsNot Nothing Then
             ' The AUTOID is taken from the old view before it is replaced; -1 means nothing to
             ' restore.
@@ -168,7 +168,7 @@ Public Class DwgChangesViewModel
     Private Sub LoadChaenges()
         Dim dt As DataTable = Nothing
         If m_SelectedPlanUebernahme IsNot Nothing Then
-            dt = TORTERIO.BLL.FMDwgChange.SelectPlanChanges(m_ds, CInt(m_SelectedPlanUebernahme("AUTOID")))
+            dt = ISH.BLL.FMDwgChange.SelectPlanChanges(m_ds, CInt(m_SelectedPlanUebernahme("AUTOID")))
         End If
         If dt IsNot Nothing Then
             Chaenges = dt.DefaultView
@@ -194,7 +194,7 @@ Public Class DwgChangesViewModel
             If m_SelectedPlanUebernahme IsNot Nothing Then
 
                 ' The transfer list is not reloaded here.
-                TORTERIO.BLL.FMDwgChange.SetPlanUbernahmeFreigegeben(m_ds, CInt(m_SelectedPlanUebernahme("AUTOID")))
+                ISH.BLL.FMDwgChange.SetPlanUbernahmeFreigegeben(m_ds, CInt(m_SelectedPlanUebernahme("AUTOID")))
                 MsgBox("Planübernahme freigegeben!", vbInformation)
             Else
                 MsgBox("Es wurde keine Planübernahme ausgewählt!", vbExclamation)
@@ -202,7 +202,7 @@ Public Class DwgChangesViewModel
 
         Catch ex As Exception
             ' Errors are logged and shown instead of reaching the command caller.
-            TORTERIO.LogHandler.ShowError(GetType(DwgChangesViewModel), "Fehler beim Freigeben.", ex)
+            ISH.LogHandler.ShowError(GetType(DwgChangesViewModel), "Fehler beim Freigeben.", ex)
         End Try
     End Sub
 
@@ -230,7 +230,7 @@ Public Class DwgChangesViewModel
             LoadPlanUebernahme()
 
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(DwgChangesViewModel), "Fehler beim Neu laden.", ex)
+            ISH.LogHandler.ShowError(GetType(DwgChangesViewModel), "Fehler beim Neu laden.", ex)
         End Try
     End Sub
 

@@ -213,4 +213,36 @@ Public Class FDocAdd
 #End Region
 
 
+    ''' <summary>
+    ''' The document the dialog describes: the chosen file (full path in txtFile.Tag), its texts,
+    ''' category and subcategory, the four dates (empty boxes give Nothing) and the mail addresses
+    ''' that are filled in.
+    ''' </summary>
+    Public ReadOnly Property Document As ISH.BLL.Documents.Document
+        Get
+            Dim doc As New ISH.BLL.Documents.Document
+            doc.SourceFile = CType(txtFile.Tag, String)
+            doc.Name = txtFile.Text
+            doc.Label = txtName.Text
+            doc.Tooltip = txtTooltip.Text
+            doc.Description = txtBezeichnung.Text
+            doc.AZ = txtAZ.Text
+            doc.CategoryId = CInt(cmbKategories.SelectedValue)
+            doc.WordId = CInt(cmbWords.SelectedValue)
+            doc.DateContract = TextDate(txtDatVertrag)
+            doc.DateBegin = TextDate(txtDatBeginn)
+            doc.DateEnd = TextDate(txtDatEnde)
+            doc.DateReminder = TextDate(txtDatErinnerung)
+            For Each txt As TextBox In {txtMail1, txtMail2, txtMail3}
+                If txt.Text.Trim <> String.Empty Then doc.Mails.Add(txt.Text.Trim)
+            Next
+            Return doc
+        End Get
+    End Property
+
+    Private Shared Function TextDate(ByVal txt As TextBox) As Date?
+        If txt.Text = String.Empty Then Return Nothing
+        Return Date.ParseExact(txt.Text, "dd.MM.yyyy", Globalization.CultureInfo.InvariantCulture)
+    End Function
+
 End Class

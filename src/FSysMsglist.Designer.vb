@@ -23,18 +23,18 @@ Partial Class FSysMsgList
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
-        Me.dgMsg = New TORTERIO.TORTERIO_DataGridView()
+        Me.dgMsg = New ISH.ISH_DataGridView()
         Me.cmdOK = New System.Windows.Forms.Button()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.colFROM_USER = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colSubject = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colMSG = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colCATEGORY = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.colStartDate = New TORTERIO.CalendarColumn()
+        Me.colStartDate = New ISH.CalendarColumn()
         Me.colUsers = New System.Windows.Forms.DataGridViewButtonColumn()
         Me.colGroups = New System.Windows.Forms.DataGridViewButtonColumn()
         Me.colDOXGroups = New System.Windows.Forms.DataGridViewButtonColumn()
-        Me.colDeleted = New TORTERIO.DataGridViewFixedCheckBoxColumn()
+        Me.colDeleted = New ISH.DataGridViewFixedCheckBoxColumn()
         Me.colFill = New System.Windows.Forms.DataGridViewTextBoxColumn()
         CType(Me.dgMsg, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
@@ -164,17 +164,17 @@ Partial Class FSysMsgList
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents dgMsg As TORTERIO.TORTERIO_DataGridView
+    Friend WithEvents dgMsg As ISH.ISH_DataGridView
     Friend WithEvents cmdOK As System.Windows.Forms.Button
     Friend WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents colFROM_USER As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colSubject As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colMSG As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colCATEGORY As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents colStartDate As TORTERIO.CalendarColumn
+    Friend WithEvents colStartDate As ISH.CalendarColumn
     Friend WithEvents colUsers As System.Windows.Forms.DataGridViewButtonColumn
     Friend WithEvents colGroups As System.Windows.Forms.DataGridViewButtonColumn
     Friend WithEvents colDOXGroups As System.Windows.Forms.DataGridViewButtonColumn
-    Friend WithEvents colDeleted As TORTERIO.DataGridViewFixedCheckBoxColumn
+    Friend WithEvents colDeleted As ISH.DataGridViewFixedCheckBoxColumn
     Friend WithEvents colFill As System.Windows.Forms.DataGridViewTextBoxColumn
 End Class

@@ -1,15 +1,15 @@
 Imports System.ComponentModel
 
 Imports System.Data
-Imports TORTERIO.XMLStructure
+Imports ISH.XMLStructure
 Imports System.Windows.Forms
-Imports TORTERIO.PlugInLib
+Imports ISH.PlugInLib
 
 Public Class FSysMsgList
 
-    Private m_ds As TORTERIODataSource
+    Private m_ds As ISHDataSource
 
-    Public Sub New(ByVal ds As TORTERIODataSource)
+    Public Sub New(ByVal ds As ISHDataSource)
         InitializeComponent()
 
         m_ds = ds
@@ -22,7 +22,7 @@ Public Class FSysMsgList
         colDeleted.FalseValue = MsgState.Normal
         colDeleted.TrueValue = MsgState.Deleted
         colDeleted.ValueType = GetType(MsgState)
-        TORTERIO.Tools.DataGridViewTools.DoubleBuffered(dgMsg, True)
+        ISH.Tools.DataGridViewTools.DoubleBuffered(dgMsg, True)
         FillList()
     End Sub
     Private Sub FillList()
@@ -129,7 +129,7 @@ Public Class FSysMsgList
             dt.AcceptChanges()
             Return True
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(FSysMsgList), "Fehler beim Speichern der Meldungen.", ex)
+            ISH.LogHandler.ShowError(GetType(FSysMsgList), "Fehler beim Speichern der Meldungen.", ex)
         End Try
     End Function
 

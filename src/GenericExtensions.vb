@@ -977,7 +977,7 @@ Public Class GenericExtensions
                     System.IO.File.Delete(fileName)
                 End If
                 If RKV2021 IsNot Nothing AndAlso RKV2021.Rows.Count > 0 Then
-                    Dim b As New Text.StringBuilder
+                    Dim b As New System.Text.StringBuilder
                     Dim headline As String = ""
                     ' Columns are tab-separated and each line ends with CR LF. The header holds
                     ' the column names, for example

@@ -18,7 +18,7 @@ Imports WeifenLuo.WinFormsUI.Docking
 ''' <summary>
 ''' IFC Plugin
 ''' </summary>
-<PlugInInfo(ProvidedName, False, "", True, "_B")>
+<PlugInInfo(IFC.ProvidedName, False, "", True, "_B")>
 Public Class IFC
     Implements IPlugIn
 

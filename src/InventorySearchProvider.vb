@@ -4,7 +4,7 @@
 ''' for the row's room id.
 ''' </summary>
 Public Class InventorySearchProvider
-    Inherits TORTERIO.Search.SearchProviderBase
+    Inherits ISH.Search.SearchProviderBase
 
     ''' <summary>
     ''' The constructor does not set this; it stays Nothing until something assigns it.
@@ -19,9 +19,9 @@ Public Class InventorySearchProvider
         End Set
     End Property
 
-    Private m_ds As TORTERIO.XMLStructure.TORTERIODataSource
+    Private m_ds As ISH.XMLStructure.ISHDataSource
 
-    Public Sub New(ByVal ds As TORTERIO.XMLStructure.TORTERIODataSource)
+    Public Sub New(ByVal ds As ISH.XMLStructure.ISHDataSource)
         MyBase.New()
         m_Id = Guid.NewGuid()
 
@@ -38,27 +38,27 @@ Public Class InventorySearchProvider
     ''' building its WHERE clause.
     ''' </summary>
     Private Sub AddParameters()
-        m_Parameters = New List(Of TORTERIO.Search.ISearchParameter)
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("INVNR", "Inventarnummer", GetType(String), "", True, " LTrim(RTrim(Inventarnummer))"))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("BEZ", "Bezeichnung", GetType(String), "", True, "LTrim(RTrim(Bezeichnung))"))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("LIEGBEZ", "Liegenschaft", GetType(String), "", True, "isnull(lieg.wirtschaftskoerper,'')"))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("OBJBEZ", "Objekt/Trakt", GetType(String), "", True, "isnull(obj.bez,'')"))
+        m_Parameters = New List(Of ISH.Search.ISearchParameter)
+        m_Parameters.Add(New ISH.Search.SearchParameter("INVNR", "Inventarnummer", GetType(String), "", True, " LTrim(RTrim(Inventarnummer))"))
+        m_Parameters.Add(New ISH.Search.SearchParameter("BEZ", "Bezeichnung", GetType(String), "", True, "LTrim(RTrim(Bezeichnung))"))
+        m_Parameters.Add(New ISH.Search.SearchParameter("LIEGBEZ", "Liegenschaft", GetType(String), "", True, "isnull(lieg.wirtschaftskoerper,'')"))
+        m_Parameters.Add(New ISH.Search.SearchParameter("OBJBEZ", "Objekt/Trakt", GetType(String), "", True, "isnull(obj.bez,'')"))
     End Sub
 
     ''' <summary>
     ''' Returns Nothing after showing a message box if anything throws, so callers must handle a
     ''' Nothing result.
     ''' </summary>
-    Public Overloads Overrides Function Search(ByVal Parameter As List(Of TORTERIO.Search.ISearchParameter)) As TORTERIO.Search.ISearchResultList
+    Public Overloads Overrides Function Search(ByVal Parameter As List(Of ISH.Search.ISearchParameter)) As ISH.Search.ISearchResultList
         Try
-            Dim erg As New TORTERIO.Search.SearchResult
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("INVNR", "Inventarnummer", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("BEZ", "Bezeichnung", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("LIEGBEZ", "Liegenschaft", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("OBJBEZ", "Objekt/Trakt", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("TUERSNR", "Türschildnummer", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUMBUCHNUMMER", "Raumbuchnummer", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RKV_ID", "Rkv Id", GetType(String)))
+            Dim erg As New ISH.Search.SearchResult
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("INVNR", "Inventarnummer", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("BEZ", "Bezeichnung", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("LIEGBEZ", "Liegenschaft", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("OBJBEZ", "Objekt/Trakt", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("TUERSNR", "Türschildnummer", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUMBUCHNUMMER", "Raumbuchnummer", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RKV_ID", "Rkv Id", GetType(String)))
 
             ' Both searches insert at index 0, so EDV rows end up ahead of SAP rows, and each
             ' block keeps its query order.
@@ -71,9 +71,9 @@ Public Class InventorySearchProvider
         End Try
         Return Nothing
     End Function
-    Private Sub SearchSAP(ByVal result As TORTERIO.Search.SearchResult, ByVal Parameter As List(Of TORTERIO.Search.ISearchParameter))
+    Private Sub SearchSAP(ByVal result As ISH.Search.SearchResult, ByVal Parameter As List(Of ISH.Search.ISearchParameter))
         '-----------------------------------------------------------------SAP-INVENTAR-------------------------------------------------------
-        If TORTERIO.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy("SAPInventar").AllowRead() = True Then
+        If ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy("SAPInventar").AllowRead() = True Then
             ' The first 6 characters of the room id must equal liegid, and the first 10 must
             ' equal liegid + '-' + objid. For an id shaped "??????-???-...", that is the
             ' "??????" part and the "??????-???" part.
@@ -88,7 +88,7 @@ Public Class InventorySearchProvider
             ' Both searches get the same parameter objects, and SearchEDV points INVNR at
             ' another column. So SQLName must be reset here on every call, or a later search
             ' would filter SAP on the EDV column.
-            For Each s As TORTERIO.Search.ISearchParameter In Parameter
+            For Each s As ISH.Search.ISearchParameter In Parameter
                 Select Case s.Name
                     Case "INVNR"
                         s.SQLName = " LTrim(RTrim(Inventarnummer))"
@@ -122,13 +122,13 @@ Public Class InventorySearchProvider
                 ' Rows whose room id is shorter than 10 characters never reach the result. The
                 ' project check uses the "??????-???" prefix.
                 If rkv_id.Length >= 10 Then
-                    If Not TORTERIO.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("SAPInventar", rkv_id.Substring(0, 10)).AllowRead Then
+                    If Not ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("SAPInventar", rkv_id.Substring(0, 10)).AllowRead Then
                         dt.Rows.RemoveAt(i)
                     Else
                         Dim dr As DataRow = dt.Rows(i)
-                        Dim erge As New TORTERIO.Search.SearchResultEntryForDataRow(dr)
+                        Dim erge As New ISH.Search.SearchResultEntryForDataRow(dr)
                         If Not IsDBNull(dr("ixfms_rkvid")) AndAlso dr("ixfms_rkvid").ToString() <> String.Empty Then
-                            erge = New TORTERIO.Search.SearchResultEntryForDataRow(dr, New TORTERIO.Search.IAttachedBase() {New TORTERIO.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, 49)})
+                            erge = New ISH.Search.SearchResultEntryForDataRow(dr, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, 49)})
                         End If
                         result.InsertResultEntry(erge, 0)
                     End If
@@ -137,9 +137,9 @@ Public Class InventorySearchProvider
 
         End If
     End Sub
-    Private Sub SearchEDV(ByVal result As TORTERIO.Search.SearchResult, ByVal Parameter As List(Of TORTERIO.Search.ISearchParameter))
+    Private Sub SearchEDV(ByVal result As ISH.Search.SearchResult, ByVal Parameter As List(Of ISH.Search.ISearchParameter))
         ' Without general read rights on Applixdaten, no asset rows are queried.
-        If TORTERIO.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy("Applixdaten").AllowRead() = True Then
+        If ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy("Applixdaten").AllowRead() = True Then
             ' An asset is linked to a person when logon_id is 'P' + PNR + '1', so PNR "123"
             ' matches logon_id "P1231". Its room comes from lrg_zimmer, or from the person's
             ' room when lrg_zimmer is null. The WHERE keeps only rows whose person has a
@@ -158,7 +158,7 @@ Public Class InventorySearchProvider
 
             ' INVNR maps to lrg_rz_inf_nr here instead of Inventarnummer. This is why
             ' SearchSAP has to reset the names.
-            For Each s As TORTERIO.Search.ISearchParameter In Parameter
+            For Each s As ISH.Search.ISearchParameter In Parameter
                 Select Case s.Name
                     Case "INVNR"
                         s.SQLName = "LTrim(RTrim(lrg_rz_inf_nr))"
@@ -191,12 +191,12 @@ Public Class InventorySearchProvider
                     End If
                 End If
                 If rkv_id.Length >= 10 Then
-                    If Not TORTERIO.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("Applixdaten", rkv_id.Substring(0, 10)).AllowRead Then
+                    If Not ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("Applixdaten", rkv_id.Substring(0, 10)).AllowRead Then
                         dt.Rows.RemoveAt(i)
                     Else
                         Dim dr As DataRow = dt.Rows(i)
-                        Dim erge As New TORTERIO.Search.SearchResultEntryForDataRow(dr)
-                        erge = New TORTERIO.Search.SearchResultEntryForDataRow(dr, New TORTERIO.Search.IAttachedBase() {New TORTERIO.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, 49)})
+                        Dim erge As New ISH.Search.SearchResultEntryForDataRow(dr)
+                        erge = New ISH.Search.SearchResultEntryForDataRow(dr, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, 49)})
                         result.InsertResultEntry(erge, 0)
                     End If
                 End If

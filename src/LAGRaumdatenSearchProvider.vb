@@ -3,7 +3,7 @@
 ''' only rooms whose id passes the DataSearch project check.
 ''' </summary>
 Public Class LAGRaumdatenSearchProvider
-    Inherits TORTERIO.Search.SearchProviderBase
+    Inherits ISH.Search.SearchProviderBase
     Private Shared m_Instance As LAGRaumdatenSearchProvider
     Public Shared Property Instance() As LAGRaumdatenSearchProvider
         Get
@@ -14,9 +14,9 @@ Public Class LAGRaumdatenSearchProvider
         End Set
     End Property
 
-    Private m_ds As TORTERIO.XMLStructure.TORTERIODataSource
+    Private m_ds As ISH.XMLStructure.ISHDataSource
 
-    Public Sub New(ByVal ds As TORTERIO.XMLStructure.TORTERIODataSource)
+    Public Sub New(ByVal ds As ISH.XMLStructure.ISHDataSource)
         MyBase.New()
         m_Id = Guid.NewGuid()
 
@@ -29,19 +29,19 @@ Public Class LAGRaumdatenSearchProvider
     End Sub
 
     Private Sub AddParameters()
-        m_Parameters = New List(Of TORTERIO.Search.ISearchParameter)
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("TSNR", "Türschildnummer", GetType(String)))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("RBNR", "Raumbuchnummer", GetType(String)))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("RKVID", "Rkv-Id", GetType(String)))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("NUTZUNG", "Raumnutzung", GetType(String)))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("LIEGBEZ", "Liegenschaftsbezeichnung", GetType(String)))
-        m_Parameters.Add(New TORTERIO.Search.SearchParameter("DBID", "Raum ID (DB)", GetType(String)) )
+        m_Parameters = New List(Of ISH.Search.ISearchParameter)
+        m_Parameters.Add(New ISH.Search.SearchParameter("TSNR", "Türschildnummer", GetType(String)))
+        m_Parameters.Add(New ISH.Search.SearchParameter("RBNR", "Raumbuchnummer", GetType(String)))
+        m_Parameters.Add(New ISH.Search.SearchParameter("RKVID", "Rkv-Id", GetType(String)))
+        m_Parameters.Add(New ISH.Search.SearchParameter("NUTZUNG", "Raumnutzung", GetType(String)))
+        m_Parameters.Add(New ISH.Search.SearchParameter("LIEGBEZ", "Liegenschaftsbezeichnung", GetType(String)))
+        m_Parameters.Add(New ISH.Search.SearchParameter("DBID", "Raum ID (DB)", GetType(String)) )
     End Sub
 
     ''' <summary>
     ''' Returns Nothing after logging the error if anything throws.
     ''' </summary>
-    Public Overloads Overrides Function Search(ByVal Parameter As List(Of TORTERIO.Search.ISearchParameter)) As TORTERIO.Search.ISearchResultList
+    Public Overloads Overrides Function Search(ByVal Parameter As List(Of ISH.Search.ISearchParameter)) As ISH.Search.ISearchResultList
         Try
             Dim strSQL As String
 
@@ -61,27 +61,27 @@ Public Class LAGRaumdatenSearchProvider
             strSQL &= "(vr.RAUM_NAME like @nutzung or @nutzung is null) and" & vbCrLf
             strSQL &= "(lieg.wirtschaftskoerper like @liegbez or @liegbez is null) )" & vbCrLf
 
-            Dim erg As New TORTERIO.Search.SearchResult
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("LiegBez", "Liegenschaft", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("ObjBez", "Objektbezeichnung", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("raum_schl", "Türschildnummer", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("rkv_id", "Rkv-Id", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("raum_name", "Raumnutzung", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_FLAECHE_AUSW_VERW_WT", "Fläche", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_BODENBELAG_TEXT", "Bodenbelag", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("DIN277_FTYP_NA_KURZ_NAME", "Nutzungsart", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_FLAETYP_DIN277_TEXT", "Flächentyp DIN 277", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_ACHSEN_ANZ", "Anz. Achsen", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_ANMERK_TEXT", "Anmerkung", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_VERWENDUNG_TEXT", "Verwendung", GetType(String)))
-            erg.Columns.Add(New TORTERIO.Search.SearchResultColumn("RAUM_ID", "RAUM ID (DB)", GetType(String)))
+            Dim erg As New ISH.Search.SearchResult
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("LiegBez", "Liegenschaft", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("ObjBez", "Objektbezeichnung", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("raum_schl", "Türschildnummer", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("rkv_id", "Rkv-Id", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("raum_name", "Raumnutzung", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_FLAECHE_AUSW_VERW_WT", "Fläche", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_BODENBELAG_TEXT", "Bodenbelag", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("DIN277_FTYP_NA_KURZ_NAME", "Nutzungsart", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_FLAETYP_DIN277_TEXT", "Flächentyp DIN 277", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_ACHSEN_ANZ", "Anz. Achsen", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_ANMERK_TEXT", "Anmerkung", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_VERWENDUNG_TEXT", "Verwendung", GetType(String)))
+            erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_ID", "RAUM ID (DB)", GetType(String)))
             ' Parameters that are not supplied stay DBNull and so disable their filter.
             Dim tsnr As Object = DBNull.Value
             Dim raumid As Object = DBNull.Value
             Dim rkvid As Object = DBNull.Value
             Dim nutzung As Object = DBNull.Value
             Dim liegbez As Object = DBNull.Value
-            For Each s As TORTERIO.Search.ISearchParameter In Parameter
+            For Each s As ISH.Search.ISearchParameter In Parameter
                 Select Case s.Name
                     Case "TSNR"
                         ' An empty value becomes DBNull, not '', because '' would only match
@@ -124,18 +124,18 @@ Public Class LAGRaumdatenSearchProvider
                     If rkv_mahnh.Length >= 14 Then
                         rkv_mahnh = rkv_mahnh.Substring(0, 14)
                     End If
-                    If Not TORTERIO.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("DataSearch", rkv_mahnh).AllowRead Then
+                    If Not ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("DataSearch", rkv_mahnh).AllowRead Then
                         Continue For
                     End If
 
-                    Dim erge As New TORTERIO.Search.SearchResultEntryForDataRow(r, New TORTERIO.Search.IAttachedBase() {New TORTERIO.Search.RKVElement("Gehe zu Raum", r("rkv_id"), 49)})
+                    Dim erge As New ISH.Search.SearchResultEntryForDataRow(r, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum", r("rkv_id"), 49)})
                     erg.AddResultEntry(erge)
                 End If
             Next
             Return erg
 
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(LAGRaumdatenSearchProvider), "Fehler beim suchen." & vbCrLf & ex.Message, ex)
+            ISH.LogHandler.ShowError(GetType(LAGRaumdatenSearchProvider), "Fehler beim suchen." & vbCrLf & ex.Message, ex)
         End Try
         Return Nothing
     End Function

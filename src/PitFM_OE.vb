@@ -131,7 +131,7 @@ Public Class PitFM_OE
             If floorids <> String.Empty Then
                 ' Read permission is checked for the floor IDs in ids. Without AllowRead
                 ' nothing is queried.
-                Dim secPolicy As ISH.Public.SecurityProvider.SecurityPolicy =
+                Dim secPolicy As Secure.Interface.SecurityPolicy =
                PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend(ProvidedName, ids)
                 If secPolicy.AllowRead = True Then
 

@@ -22,7 +22,7 @@ Partial Class PropertyGrid
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.HelpProvider1 = New TORTERIO.BLL.TORTERIOHelpProvider()
+        Me.HelpProvider1 = New ISH.BLL.ISHHelpProvider()
         Me.SuspendLayout()
         '
         'PropertyGrid

@@ -1,36 +1,36 @@
-Imports TORTERIO.Classes
-Imports TORTERIO.PlugInLib
-Imports TORTERIO.UIEditors
-Imports TORTERIO.TypeConverters
-Imports TORTERIO.XMLStructure
-Imports TORTERIO.XMLStructure.XMLDocument
-Imports TORTERIO.XMLStructure.Enums
+Imports ISH.Classes
+Imports ISH.PlugInLib
+Imports ISH.UIEditors
+Imports ISH.TypeConverters
+Imports ISH.XMLStructure
+Imports ISH.XMLStructure.XMLDocument
+Imports ISH.XMLStructure.Enums
 Imports System.ComponentModel
-Imports TORTERIO.TORTERIO2DEngine.TORTERIODocuments
-Imports TORTERIO.TORTERIO2DEngine.TORTERIOGraphObjects
-Imports TORTERIO.TORTERIO2DEngine
+Imports ISH.ISH2DEngine.ISHDocuments
+Imports ISH.ISH2DEngine.ISHGraphObjects
+Imports ISH.ISH2DEngine
 Imports System.Drawing.Design
 Imports System.Reflection
-Imports TORTERIO.TORTERIOCollections
-Imports TORTERIO.TORTERIO2DEngine.Commands
-Imports TORTERIO.PlugInLib.Commands
-Imports TORTERIO.PlugInLib.Classes
-Imports TORTERIO.Commands
-Imports TORTERIO.PlugInLib.Infrastructure
-Imports TORTERIO.Enums
-Imports TORTERIO.LogHandler
-Imports TORTERIO.Models
-Imports TORTERIO.Classes.TORTERIOPropertyGrid
-Imports TORTERIO.TORTERIO_Theming
+Imports ISH.ISHCollections
+Imports ISH.ISH2DEngine.Commands
+Imports ISH.PlugInLib.Commands
+Imports ISH.PlugInLib.Classes
+Imports ISH.Commands
+Imports ISH.PlugInLib.Infrastructure
+Imports ISH.Enums
+Imports ISH.LogHandler
+Imports ISH.Models
+Imports ISH.Classes.ISHPropertyGrid
+Imports ISH.ISH_Theming
 
 Public Class PropertyGrid
     Inherits UserControl
-    Implements TORTERIO.PlugInLib.IPropertyGrid
+    Implements ISH.PlugInLib.IPropertyGrid
 
 
     Private m_UserExpendedElements As New Dictionary(Of String, String)
     Private pDropEvent As Boolean
-    Private m_PropGrid As New TORTERIO.TORTERIOPropertyGrid("Eigenschaften")
+    Private m_PropGrid As New ISH.ISHPropertyGrid("Eigenschaften")
     Private m_SelectedObject As Object
     Private m_FirstSelectedObject As Boolean = True
 
@@ -64,7 +64,7 @@ Public Class PropertyGrid
     ''' added to the set. After that, every category is expanded exactly when its label is in the
     ''' set.
     ''' </summary>
-    Private Sub ExpandLastExpandedGridItems(ByVal value As TORTERIOTypeDescriptor)
+    Private Sub ExpandLastExpandedGridItems(ByVal value As ISHTypeDescriptor)
         Try
             If m_PropGrid.PropertyGrid.RootGridEntry IsNot Nothing AndAlso value.Categories.Contains("Themenfelder") Then
                 For Each o As GridItem In m_PropGrid.PropertyGrid.RootGridEntry.Children
@@ -93,7 +93,7 @@ Public Class PropertyGrid
     ''' <value>Das ausgewählte Objekt</value>
     ''' <returns>Das ausgewählte Objekt</returns>
     ''' <remarks>Wird meist zur Übergabe der selektierten Objekt aus einem Grid an das aktuell aktive verwendet</remarks>
-    Public Property SelectedObject Implements TORTERIO.PlugInLib.IPropertyGrid.SelectedObject
+    Public Property SelectedObject Implements ISH.PlugInLib.IPropertyGrid.SelectedObject
         Get
             Return m_PropGrid.SelectedObject
         End Get
@@ -253,7 +253,7 @@ Public Class PropertyGrid
     Sub DrawingChanged2()
         Try
             If XMLDoc.CurrentXMLDoc.GraphDoc IsNot Nothing Then
-                Dim undoredo As TORTERIO.TORTERIO2DEngine.TORTERIODocuments.ISHGDocument = XMLDoc.CurrentXMLDoc.GraphDoc
+                Dim undoredo As ISH.ISH2DEngine.ISHDocuments.ISHGDocument = XMLDoc.CurrentXMLDoc.GraphDoc
                 setSelectButtonState()
             End If
         Catch ex As Exception
@@ -277,18 +277,18 @@ Public Class PropertyGrid
     End Sub
 
     ''' <summary>Wird nach Ändern eines Attributwertes aufgerufen</summary>
-    Private Sub m_PropGrid_PropertyValueChanged(sender As Object, e As TORTERIO.TORTERIOPropertyGrid.TORTERIOPropertyValueChangedEventArgs)
+    Private Sub m_PropGrid_PropertyValueChanged(sender As Object, e As ISH.ISHPropertyGrid.ISHPropertyValueChangedEventArgs)
         Try
             If PlugInManager.Instance.ElementsDataProviders.ContainsKey("BaseObjectData") Then
                 Dim dataProvider As IElementsDataProvider = PlugInManager.Instance.ElementsDataProviders("BaseObjectData")
                 ' An edit is written to every selected object's descriptor and then published
-                ' once. Each object must carry a TORTERIOGraphNode. If one does not, the cast
+                ' once. Each object must carry a ISHGraphNode. If one does not, the cast
                 ' throws and is logged, nothing is published, and the objects already handled keep
                 ' the new value.
-                If TypeOf SelectedObject Is TORTERIOTypeDescriptor AndAlso DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects, ArrayList).Count >= 1 Then
+                If TypeOf SelectedObject Is ISHTypeDescriptor AndAlso DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects, ArrayList).Count >= 1 Then
                     Dim Objects As New List(Of ISHGBase)
                     For Each ObjectBase As ISHGBase In XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects
-                        Dim TypeDescriptor As TORTERIOTypeDescriptor = DirectCast(ObjectBase.AttachedObjects, TORTERIOGraphNode).ThemeFieldValues
+                        Dim TypeDescriptor As ISHTypeDescriptor = DirectCast(ObjectBase.AttachedObjects, ISHGraphNode).ThemeFieldValues
                         ' Multi-selection shows only shared attributes, so the edited name exists
                         ' on every selected object.
                         TypeDescriptor.GetProperty(e.PropertyName).SetValue(TypeDescriptor, e.NewValue)
@@ -298,7 +298,7 @@ Public Class PropertyGrid
                 End If
             End If
         Catch ex As Exception
-            TORTERIO.LogHandler.LogError(GetType(WPFPropertyDoc), ex.ToString, ex)
+            ISH.LogHandler.LogError(GetType(WPFPropertyDoc), ex.ToString, ex)
         End Try
     End Sub
 
@@ -319,8 +319,8 @@ Public Class PropertyGrid
                         ' The selected drawing objects are merged into one descriptor. If they
                         ' share no attribute, the first object's attached object is shown as it
                         ' is.
-                        Dim TypeDescriptor As New TORTERIOTypeDescriptor
-                        Dim Properties As Dictionary(Of String, TORTERIOTypeDescriptor.cTORTERIOProperty) = Me.GetCommonProperties(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects)
+                        Dim TypeDescriptor As New ISHTypeDescriptor
+                        Dim Properties As Dictionary(Of String, ISHTypeDescriptor.cISHProperty) = Me.GetCommonProperties(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects)
                         If Properties.Count = 0 Then ' kein gemeinsames Attribut
                             selectedObj = XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects(0).AttachedObjects
                         Else
@@ -338,7 +338,7 @@ Public Class PropertyGrid
         m_PropGrid.SelectedObject = selectedObj
         ' Status icons and restored expansion apply only to descriptors. Other objects are shown
         ' unchanged.
-        If TypeOf selectedObj Is TORTERIOTypeDescriptor Then
+        If TypeOf selectedObj Is ISHTypeDescriptor Then
             AddPropertyStateImage(selectedObj)
             ExpandLastExpandedGridItems(selectedObj)
         End If
@@ -347,19 +347,19 @@ Public Class PropertyGrid
     ''' <summary>Ermittelt aus einer Liste von Objekten alle Attribute, die bei ALLEN Objekten verfügbar sind.</summary>
     ''' <param name="Objects">Liste mit ausgewählten Objekten</param>
     ''' <returns>Gemeinsame Attribute der ausgewählten Objekte</returns>
-    Private Function GetCommonProperties(ByVal Objects As TORTERIOHashArrayList) As Dictionary(Of String, TORTERIOTypeDescriptor.cTORTERIOProperty)
+    Private Function GetCommonProperties(ByVal Objects As ISHHashArrayList) As Dictionary(Of String, ISHTypeDescriptor.cISHProperty)
         ' An attribute counts as common only when its count equals Objects.Count. An object
         ' without a graph node or descriptor adds nothing but still counts toward the total, so
         ' one such object empties the result. Example: with 3 objects, "Länge" found 3 times is
         ' kept and "Farbe" found 2 times is dropped.
         Dim PropertyCount As New Dictionary(Of String, Integer)
-        Dim Props As New Dictionary(Of String, TORTERIOTypeDescriptor.cTORTERIOProperty)
+        Dim Props As New Dictionary(Of String, ISHTypeDescriptor.cISHProperty)
 
         For Each ObjectBase As ISHGBase In Objects
-            If TypeOf ObjectBase.AttachedObjects Is TORTERIOGraphNode Then
-                Dim typeDescriptor As TORTERIOTypeDescriptor = DirectCast(ObjectBase.AttachedObjects, TORTERIOGraphNode).ThemeFieldValues
+            If TypeOf ObjectBase.AttachedObjects Is ISHGraphNode Then
+                Dim typeDescriptor As ISHTypeDescriptor = DirectCast(ObjectBase.AttachedObjects, ISHGraphNode).ThemeFieldValues
                 If typeDescriptor IsNot Nothing Then
-                    For Each PropertyRoot As TORTERIOTypeDescriptor.cTORTERIOProperty In typeDescriptor.GetProperties()
+                    For Each PropertyRoot As ISHTypeDescriptor.cISHProperty In typeDescriptor.GetProperties()
 
                         If PropertyCount.ContainsKey(PropertyRoot.Name) Then
                             PropertyCount(PropertyRoot.Name) += 1
@@ -373,7 +373,7 @@ Public Class PropertyGrid
                 End If
             End If
         Next
-        Dim CommonProperties As New Dictionary(Of String, TORTERIOTypeDescriptor.cTORTERIOProperty)
+        Dim CommonProperties As New Dictionary(Of String, ISHTypeDescriptor.cISHProperty)
         For Each PropertyName As String In PropertyCount.Keys
             If PropertyCount.Item(PropertyName) = Objects.Count Then
                 CommonProperties.Add(PropertyName, Props(PropertyName))
@@ -387,28 +387,28 @@ Public Class PropertyGrid
     ''' <param name="Objects">Liste mit ausgewählten Objekten</param>
     ''' <param name="Properties">Dictionary mit gemeinsamen Attributen der übergebenen Objekte</param>
     ''' <returns>TypeDescriptor mit Attributen und deren Multiselect-Inhalte als Wert</returns>
-    Private Function CreateMultiSelectTypeDescriptor(ByVal Objects As TORTERIOHashArrayList, ByVal Properties As Dictionary(Of String, TORTERIOTypeDescriptor.cTORTERIOProperty)) As TORTERIOTypeDescriptor
-        Dim TypeDescriptor As New TORTERIOTypeDescriptor
-        Dim TDs As List(Of TORTERIOTypeDescriptor) = (From Base As ISHGBase In Objects Select DirectCast(Base.AttachedObjects, TORTERIOGraphNode).ThemeFieldValues).ToList
+    Private Function CreateMultiSelectTypeDescriptor(ByVal Objects As ISHHashArrayList, ByVal Properties As Dictionary(Of String, ISHTypeDescriptor.cISHProperty)) As ISHTypeDescriptor
+        Dim TypeDescriptor As New ISHTypeDescriptor
+        Dim TDs As List(Of ISHTypeDescriptor) = (From Base As ISHGBase In Objects Select DirectCast(Base.AttachedObjects, ISHGraphNode).ThemeFieldValues).ToList
         ' Pairs each common property with each object's descriptor, so there is one value per
         ' object per property. Example: 2 properties and 3 objects give 6 entries, grouped into 2
         ' lists of 3 values.
-        Dim batchedProps = From Prop As TORTERIOTypeDescriptor.cTORTERIOProperty In Properties.Values
-                                     From TFV As TORTERIOTypeDescriptor In TDs
+        Dim batchedProps = From Prop As ISHTypeDescriptor.cISHProperty In Properties.Values
+                                     From TFV As ISHTypeDescriptor In TDs
                                      Select New With {.Prop = Prop, .Value = TFV(Prop.Name)}
         Dim groupedPropVal = From entry In batchedProps Group By PropertyName = entry.Prop.Name Into Group
         Dim groupedValues = From e In groupedPropVal Select PropertyName = e.PropertyName, Value = ConcatValues(e.Group)
         Dim FieldTable As DataTable = Nothing
         For Each e In groupedValues
-            Dim ChosenProperty As TORTERIOTypeDescriptor.cTORTERIOProperty = Properties(e.PropertyName)
+            Dim ChosenProperty As ISHTypeDescriptor.cISHProperty = Properties(e.PropertyName)
             ' The field table is taken once, from the owner of the first property, and used for
             ' every property.
-            If FieldTable Is Nothing Then FieldTable = DirectCast(ChosenProperty.CallerClass, TORTERIOGraphNode).Theme.FieldTable
+            If FieldTable Is Nothing Then FieldTable = DirectCast(ChosenProperty.CallerClass, ISHGraphNode).Theme.FieldTable
             Dim editor As Object = ChosenProperty.Editor
             Dim converter As TypeConverter = ChosenProperty.Converter
             Dim [readonly] As Boolean = True
             Dim hasDefinedEditor As Boolean = Not ChosenProperty.Editor Is Nothing
-            Dim hasTORTERIOConverter As Boolean = Not ChosenProperty.TORTERIOTypeConverter Is Nothing
+            Dim hasISHConverter As Boolean = Not ChosenProperty.ISHTypeConverter Is Nothing
 
             If m_PropGrid.IsMarkupActive Then
                 ' Apostrophes are doubled so that names containing them stay valid in the
@@ -418,7 +418,7 @@ Public Class PropertyGrid
                 ' its type is "Zeichenfolge" or "Datenbankfeld". Any other type stays read-only.
                 ' With zero or several rows, the property's own flag decides.
                 If SearchedRows IsNot Nothing AndAlso SearchedRows.Length = 1 Then
-                    If SearchedRows(0).Item(TORTERIOTheme.ThemeFieldCols.Type).ToString = "Zeichenfolge" OrElse SearchedRows(0).Item(TORTERIOTheme.ThemeFieldCols.Type).ToString = "Datenbankfeld" Then
+                    If SearchedRows(0).Item(ISHTheme.ThemeFieldCols.Type).ToString = "Zeichenfolge" OrElse SearchedRows(0).Item(ISHTheme.ThemeFieldCols.Type).ToString = "Datenbankfeld" Then
                         [readonly] = False
                     End If
                 Else
@@ -430,7 +430,7 @@ Public Class PropertyGrid
 
             ' With more than one collected value and no editor or own converter, the choices
             ' offered are the values joined with ";".
-            If Not hasTORTERIOConverter AndAlso Not hasDefinedEditor AndAlso e.Value.Count > 1 Then
+            If Not hasISHConverter AndAlso Not hasDefinedEditor AndAlso e.Value.Count > 1 Then
                 converter = GetTypeConverter(e.Value)
             End If
 
@@ -448,7 +448,7 @@ Public Class PropertyGrid
         Return New MultiSelectEditorClass With {.AllValues = Value.ToStringArray}
     End Function
 
-    Private Function GetTypeConverter(ByVal Value As MultiSelectValue) As TORTERIO.TypeConverters.StringSepSelectConverter
+    Private Function GetTypeConverter(ByVal Value As MultiSelectValue) As ISH.TypeConverters.StringSepSelectConverter
         Return New StringSepSelectConverter With {.StdValues = Join(Value.ToStringArray, ";")}
     End Function
 
@@ -465,8 +465,8 @@ Public Class PropertyGrid
         Return MSV
     End Function
 
-    Private Sub AddPropertyStateImage(ByVal typeDescriptor As TORTERIOTypeDescriptor)
-        For Each prop As TORTERIOTypeDescriptor.cTORTERIOProperty In typeDescriptor.GetProperties
+    Private Sub AddPropertyStateImage(ByVal typeDescriptor As ISHTypeDescriptor)
+        For Each prop As ISHTypeDescriptor.cISHProperty In typeDescriptor.GetProperties
             ' Adds a "colour by this property" icon to every property. Clicking it runs
             ' PropertyValueUIHandler.
             prop.PropertyValueUIItems.Add(New PropertyValueUIItem(My.Resources.PropertyStateColor, New PropertyValueUIItemInvokeHandler(AddressOf PropertyValueUIHandler), "Färben nach dieser Eigenschaft"))
@@ -476,12 +476,12 @@ Public Class PropertyGrid
 
     Private Sub PropertyValueUIHandler(ByVal context As ITypeDescriptorContext, ByVal pd As System.ComponentModel.PropertyDescriptor, ByVal item As PropertyValueUIItem)
         Try
-            Dim prop As TORTERIOTypeDescriptor.cTORTERIOProperty = DirectCast(pd, TORTERIOTypeDescriptor.cTORTERIOProperty)
+            Dim prop As ISHTypeDescriptor.cISHProperty = DirectCast(pd, ISHTypeDescriptor.cISHProperty)
             ' The list is cleared first, then the property is set as "Category;Name", then
             ' colouring is switched on. Errors are ignored.
-            TORTERIO.SessionService.Set("PropertyColor_ClearPropertyList", Nothing)
-            TORTERIO.SessionService.Set("PropertyColor_SetColorProperty", prop.Category & ";" & prop.Name)
-            TORTERIO.SessionService.Set("PropertyColor_SetColoringOnOff", "True")
+            ISH.SessionService.Set("PropertyColor_ClearPropertyList", Nothing)
+            ISH.SessionService.Set("PropertyColor_SetColorProperty", prop.Category & ";" & prop.Name)
+            ISH.SessionService.Set("PropertyColor_SetColoringOnOff", "True")
         Catch ex As Exception
         End Try
     End Sub

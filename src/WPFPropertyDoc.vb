@@ -29,7 +29,7 @@ Public Class WPFPropertyDoc
 		m_PropertyGrid.DrawingChanged()
 	End Sub
 	
-	Public Overrides Sub SelectedGraphElementsChanged(ByVal Elements As ISHCollections.ISHHashArrayList)
+	Public Overrides Sub SelectedGraphElementsChanged(ByVal Elements As ISH.ISHCollections.ISHHashArrayList)
 		
 		If Not (Elements Is Nothing) Then
 			' One element shows its attached node's theme field values, not the element itself;

@@ -122,11 +122,11 @@ Public Class ucServerFiles
         End Try
     End Sub
 
-    Public Sub OnStartup() Implements ISH.PlugInLib.IPlugIn.OnStartup
+    Public Sub OnStartup()
 
     End Sub
 
-    Public Sub OnSelectedElementChanged() Implements ISH.PlugInLib.IPlugIn.OnSelectedElementChanged
+    Public Sub OnSelectedElementChanged()
 
     End Sub
 
@@ -805,7 +805,7 @@ Public Class ucServerFiles
                 End Select
             End If
 
-            Dim FAdd As New FDocAdd(m_ds, PlugInLib.PlugInManager.Instance.SecurityProvider.CurrentUser, "", "", "")
+            Dim FAdd As New FDocAdd(m_ds)
             If FAdd.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Dim doc As Document
 
@@ -822,6 +822,25 @@ Public Class ucServerFiles
             LogHandler.ShowError(GetType(ucServerFiles), "Fehler beim Dokumente hinzufügen " & vbNewLine & ex.Message, ex)
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the selected link after a Yes in the confirmation box: its T_DOC_EXT and ixDoc
+    ''' rows, then reloads the list.
+    ''' </summary>
+    Private Sub cmdDelete_Click(sender As Object, e As EventArgs)
+        Try
+            If lstItems.SelectedItems.Count <> 1 Then Exit Sub
+            Dim row As DataRow = CType(lstItems.SelectedItems.Item(0).Tag, DataRow)
+            If MsgBox("Soll die Verknüpfung """ & row("Name").ToString & """ gelöscht werden?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Verknüpfung löschen...") <> MsgBoxResult.Yes Then Exit Sub
+
+            m_ds.ExcecuteNonQuery("DELETE FROM T_DOC_EXT WHERE DocID=@id", {m_ds.GetNewParameter("id", row("ID"))})
+            m_ds.ExcecuteNonQuery("DELETE FROM ixDoc WHERE ID=@id", {m_ds.GetNewParameter("id", row("ID"))})
+
+            cmbRange_SelectedValueChanged(Me, Nothing)
+        Catch ex As Exception
+            LogHandler.ShowError(GetType(ucServerFiles), "Fehler beim Löschen der Verknüpfung " & vbNewLine & ex.Message, ex)
+        End Try
     End Sub
 
     Private Function GetLiegObjRootFolder(ByVal CatId As Integer, ByVal WordID As Integer, ByVal LiegObjId As String) As String
