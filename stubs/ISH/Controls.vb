@@ -173,8 +173,19 @@ Namespace ISH.PropertyGridEx
         Public Property DrawFlatToolbar As Boolean
         Public Shadows Property HelpBorderColor As Color
         Public Shadows Property ViewBorderColor As Color
+        ''' <summary>The grid's own tool strip: sort buttons and separators, as the WinForms grid shows them.</summary>
         Public ReadOnly Property ToolStrip As New ToolStrip
         Public Property ShowCustomProperties As Boolean
+
+        Public Sub New()
+            ToolStrip.Items.Add(New ToolStripButton("Kategorisiert", Nothing, Sub() PropertySort = PropertySort.Categorized))
+            ToolStrip.Items.Add(New ToolStripButton("Alphabetisch", Nothing, Sub() PropertySort = PropertySort.Alphabetical))
+            ToolStrip.Items.Add(New ToolStripSeparator)
+            ToolStrip.Items.Add(New ToolStripButton("Eigenschaftenseiten") With {.Enabled = False})
+            ToolStrip.Items.Add(New ToolStripSeparator)
+            ToolStrip.Dock = DockStyle.Top
+            Controls.Add(ToolStrip)
+        End Sub
         Public Property ShowCustomPropertiesSet As Boolean
         Public ReadOnly Property Item As New CustomPropertyCollection
         Public ReadOnly Property ItemSet As New CustomPropertyCollectionSet

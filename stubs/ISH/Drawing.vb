@@ -68,6 +68,11 @@ Namespace ISH.XMLStructure
             Return p
         End Function
 
+        Public Sub RemoveProperty(ByVal name As String)
+            m_Properties.RemoveAll(Function(x) x.Name = name)
+            m_Values.Remove(name)
+        End Sub
+
         Public Function GetProperty(ByVal name As String) As cISHProperty
             Return m_Properties.FirstOrDefault(Function(p) p.Name = name)
         End Function

@@ -1,5 +1,6 @@
 ' Stand-in for the host framework's data source (ISH.XMLStructure.ISHDataSource).
-' The host talks to SQL Server; this one talks to PostgreSQL through Npgsql 4.1.13.
+' The host talks to SQL Server; this one talks to PostgreSQL through Npgsql (the package
+' referenced in ISH.vbproj; the code runs alike on the 4.1 and 5.0 series).
 ' The plug-ins' T-SQL is kept as written: before a statement runs, Rewrite turns the few
 ' T-SQL forms PostgreSQL cannot parse into PostgreSQL ones, and stubs/db/compat.sql supplies
 ' the rest (isnull, len, + on text, rkv.GetAttValue, collation Latin1_General_CI_AS).

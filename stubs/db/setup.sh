@@ -4,6 +4,8 @@
 # Starts the cluster when it is down, creates role and database garlaren, and loads
 # compat.sql and schema.sql into a freshly created database (an existing one is dropped,
 # so every run starts from the same state). With --demo it also loads demo.sql.
+# The database sorts text with the ICU collation de-DE, which orders like SQL Server's
+# Latin1_General collations (case and umlauts in dictionary order); equality stays exact.
 #
 # Connection string of the result:
 #   Host=127.0.0.1;Port=5432;Username=garlaren;Password=garlaren;Database=garlaren
@@ -52,7 +54,8 @@ SQL
 as_postgres "-d postgres -o /dev/null" <<SQL
 SELECT pg_terminate_backend(pid) FROM pg_stat_activity WHERE datname = '$db' AND pid <> pg_backend_pid();
 DROP DATABASE IF EXISTS $db;
-CREATE DATABASE $db OWNER $role ENCODING 'UTF8' TEMPLATE template0;
+CREATE DATABASE $db OWNER $role ENCODING 'UTF8' TEMPLATE template0
+    LOCALE 'C.UTF-8' LOCALE_PROVIDER icu ICU_LOCALE 'de-DE';
 SQL
 
 # Load as the owner over TCP, the way the plug-ins connect, so every object belongs to it.
@@ -62,8 +65,10 @@ load() {
 
 load "$here/compat.sql"
 load "$here/schema.sql"
+load "$here/host.sql"
 if [ "$demo" = 1 ]; then
     load "$here/demo.sql"
+    load "$here/host-demo.sql"
 fi
 
 echo "database $db ready (demo rows: $([ "$demo" = 1 ] && echo yes || echo no))"
