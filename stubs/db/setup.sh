@@ -12,7 +12,7 @@
 set -euo pipefail
 
 here="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
-db=garlaren
+db="${GARLAREN_DB:-garlaren}"
 role=garlaren
 password=garlaren
 

@@ -7,7 +7,8 @@ Imports ISH.XMLStructure
 Imports ISH.XMLStructure.XMLDocument
 
 Public Module TestEnv
-    Public Const ConnectionString As String = "Host=127.0.0.1;Port=5432;Username=garlaren;Password=garlaren;Database=garlaren"
+    ''' <summary>The test database: GARLAREN_DB names it, as for stubs/db/setup.sh.</summary>
+    Public ReadOnly Property ConnectionString As String = "Host=127.0.0.1;Port=5432;Username=garlaren;Password=garlaren;Database=" & If(Environment.GetEnvironmentVariable("GARLAREN_DB"), "garlaren")
 
     Public ReadOnly Property Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "garlaren-tests")
 
