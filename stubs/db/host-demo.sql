@@ -23,3 +23,19 @@ INSERT INTO rkvview.t_resources (reskey, lang, text) VALUES
     ('GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuRaumbuchBericht', 'de-AT', 'Raumbuch Bericht'),
     ('GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl', 'de-AT', 'Inventarvergleich'),
     ('GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste', 'de-AT', 'Raumliste exportieren');
+
+-- Report universe of the demo data sets in t_report_datasets (demo.sql): Raumbuch, its table
+-- sub data set (Word) and its Flächen sub data set (Excel).
+INSERT INTO rkvview.t_universe_columns (dataset_id, report_column_name, column_display_name, datasource_displayname, column_name, datatype) VALUES
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'RB_RKV_ID', 'RKV-Id', 'Raum', 'RKV_ID', 'txt'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'RB_RAUMNAME', 'Raumname', 'Raum', 'RAUMNAME', 'txt'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'RB_NETTOFLAECHE', 'Nettofläche', 'Raum', 'NETTOFLAECHE', 'dez'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'RB_PERSONEN', 'Personen', 'Raum', 'PERSONEN', 'int'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'RB_STICHTAG', 'Stichtag', 'Bericht', 'STICHTAG', 'dat'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'RB_INVENTAR', 'Inventar', 'Raum', 'INVENTAR', 'tab'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'INV_NR', 'Inventarnummer', 'Inventar', 'INVENTARNUMMER', 'txt'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'INV_BEZ', 'Bezeichnung', 'Inventar', 'BEZEICHNUNG', 'txt'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'INV_ANSCHAFFUNG', 'Anschaffung', 'Inventar', 'ANSCHAFFUNG', 'dat'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'INV_WERT', 'Wert', 'Inventar', 'WERT', 'dez'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a03', 'FL_NUTZUNG', 'Nutzung', 'Flächen', 'NUTZUNG', 'txt'),
+    ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a03', 'FL_FLAECHE', 'Fläche', 'Flächen', 'FLAECHE', 'dez');

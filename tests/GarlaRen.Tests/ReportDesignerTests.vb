@@ -1,0 +1,225 @@
+' The report designer as the settings menu opens it: Word placeholders, template files and
+' Excel templates on the test's data sets and universe columns.
+Imports System.Reflection
+Imports ISH.PlugInLib
+Imports OfficeOpenXml
+
+Public Class ReportDesignerTests
+    Implements IDisposable
+
+    Private Const Main As String = "6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01"
+    Private ReadOnly m_Form As Form
+    Private ReadOnly m_Uc As Control
+
+    ''' <summary>Loads the data sets and columns, then opens the designer from the settings menu.</summary>
+    Public Sub New()
+        TestEnv.Reset({"ReportDesigner:rw"})
+        TestEnv.Exec("INSERT INTO t_report_datasets VALUES ('" & Main & "', 'RB', 'Raumbuch', NULL), " &
+                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'RB_tab_INV', 'Inventar', '" & Main & "'), " &
+                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a03', 'RB_FL', 'Flächen', '" & Main & "'), " &
+                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a04', 'ZZ', 'Zähler', NULL)")
+        TestEnv.Exec("INSERT INTO rkvview.t_universe_columns VALUES " &
+                     "('" & Main & "', 'RAUM', 'Raumname', 'Raum', 'RAUM', 'txt'), ('" & Main & "', 'FLAECHE', 'Fläche', 'Raum', 'FLAECHE', 'dez'), " &
+                     "('" & Main & "', 'VON', 'Gültig von', 'Raum', 'VON', 'dat'), ('" & Main & "', 'BIS', 'Gültig bis', 'Raum', 'BIS', 'dat'), " &
+                     "('" & Main & "', 'INV', 'Inventar', 'Raum', 'INV', 'tab'), " &
+                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'NR', 'Nummer', 'Inventar', 'NR', 'txt'), ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'DATUM', 'Datum', 'Inventar', 'DATUM', 'dat'), " &
+                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a03', 'NUTZUNG', 'Nutzung', 'Flächen', 'NUTZUNG', 'txt')")
+        ' templates: RB_ files of the data set, one of another data set, an Office temp file
+        For Each f In {"Word/RB_Alt.dotx", "Word/ZZ_Fremd.dotx", "Word/~$RB_Alt.dotx", "Excel/RB_Vorlage.xltx"}
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Tpl(f)))
+            IO.File.WriteAllText(Tpl(f), "")
+        Next
+        Using p As New ExcelPackage(New IO.FileInfo(Tpl("Excel/RB_Liste.xlsx")))
+            p.Workbook.Worksheets.Add("Raumbuch").Cells("A1:B2").LoadFromArrays({New Object() {"RAUM", "FLAECHE"}, New Object() {"Raum", "Fläche"}})
+            p.Workbook.Worksheets.Add("Fremd").Cells("A1").Value = "bleibt"
+            p.Save()
+        End Using
+        TestEnv.StartGenericExtensions()
+        Dim settings = TestEnv.AnnounceMainMenu().Items.OfType(Of ToolStripMenuItem).Last
+        settings.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(i) i.Text.EndsWith("mnuReportdesigner")).PerformClick()
+        m_Form = Application.OpenForms.OfType(Of GarlaRen.FReportDesigner).Single
+        m_Uc = m_Form.Controls.Find("UcReportDesigner1", True)(0)
+    End Sub
+
+    Private Shared Function Tpl(ByVal name As String) As String
+        Return IO.Path.Combine(PlugInManager.ReportsPath, name)
+    End Function
+
+    Private Function Nodes(ByVal treeName As String) As String()
+        Return C(Of TreeView)(treeName).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray
+    End Function
+
+    ''' <summary>Ends a label edit of the templates tree with the given text, as the user does.</summary>
+    Private Sub Rename(ByVal node As TreeNode, ByVal label As String)
+        If Not node.IsEditing Then node.BeginEdit()
+        C(Of TreeView)("tvTemplates").Controls.OfType(Of TextBox).Single.Text = label
+        node.EndEdit(False)
+    End Sub
+
+    ''' <summary>
+    ''' Right-clicks a template node and clicks the menu entry. Mono's tree shows the node's menu
+    ''' without its SourceControl, which .NET sets on the right click: set here as .NET does.
+    ''' </summary>
+    Private Sub MenuClick(ByVal node As TreeNode, ByVal entry As String)
+        Dim tree = C(Of TreeView)("tvTemplates")
+        tree.SelectedNode = node
+        Dim menu = node.ContextMenuStrip
+        menu.GetType.GetMethod("SetSourceControl", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(menu, {tree})
+        menu.Show(tree, Point.Empty)
+        Raise(menu, "OnItemClicked", New ToolStripItemClickedEventArgs(menu.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = entry)))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' Mono's grid raises RowsRemoved while disposing; an empty table string needs no tree node
+        DirectCast(C(Of DataGridView)("adgTable").DataSource, DataTable).Rows.Clear()
+        m_Form.Dispose()
+    End Sub
+
+    Private Function C(Of T As Control)(ByVal name As String) As T
+        Return DirectCast(m_Uc.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>Raises a control's event as a user action would (OnDragDrop, OnCellClick ...).</summary>
+    Private Shared Sub Raise(ByVal ctl As Control, ByVal onEvent As String, ByVal args As EventArgs)
+        ctl.GetType.GetMethods(BindingFlags.NonPublic Or BindingFlags.Instance).First(Function(m) m.Name = onEvent AndAlso m.GetParameters.Length = 1).Invoke(ctl, {args})
+    End Sub
+
+    ''' <summary>Drops the designer's own drag marker (InternalDataRowViewDragDrop ...) on a control.</summary>
+    Private Shared Sub Drop(ByVal target As Control, ByVal marker As String)
+        Dim data As New DataObject(Activator.CreateInstance(GetType(GarlaRen.ucReportDesigner).GetNestedType(marker, BindingFlags.NonPublic), True))
+        Raise(target, "OnDragDrop", New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+    End Sub
+
+    Private Sub SelectColumns(ParamArray names As String())
+        Dim grid = C(Of DataGridView)("adgColumns")
+        grid.ClearSelection()
+        For Each n In names
+            grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("colColName").Value) = n).Selected = True
+        Next
+    End Sub
+
+    Private Function Shown(ByVal gridName As String, ByVal col As String) As String()
+        Return C(Of DataGridView)(gridName).Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(col).Value)).ToArray
+    End Function
+
+    <Fact>
+    Public Sub WordModeBuildsFieldAndTableStrings()
+        ' the tree holds the main data set and its "_tab_" sub data set; the grid the main set's columns
+        Dim tree = C(Of TreeView)("tvDataSets")
+        Assert.Equal({"Raumbuch", "Inventar"}, tree.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Assert.Equal({"BIS", "FLAECHE", "RAUM", "VON"}, Shown("adgColumns", "colColName").OrderBy(Function(x) x))
+        C(Of ISH.DataGridFilterBox)("dgfbColumns").SetFiltertext = "Gültig"
+        Assert.Equal({"BIS", "VON"}, Shown("adgColumns", "colColName").OrderBy(Function(x) x))
+
+        SelectColumns("VON", "BIS")
+        Assert.Equal("{{VON(dd.MM.yyyy)}};{{BIS(dd.MM.yyyy)}}", C(Of TextBox)("tbSingleField").Text)
+        C(Of ComboBox)("cmbSeparator").SelectedIndex = 1
+        Raise(C(Of Button)("btnCopySingle"), "OnClick", EventArgs.Empty)
+        Assert.Equal("{{VON(dd.MM.yyyy)}},{{BIS(dd.MM.yyyy)}}", Clipboard.GetText)
+
+        ' the sub data set: dropped columns build the table string
+        C(Of ISH.DataGridFilterBox)("dgfbColumns").SetFiltertext = ""
+        tree.SelectedNode = tree.Nodes(1)
+        Assert.Equal({"DATUM", "NR"}, Shown("adgColumns", "colColName").OrderBy(Function(x) x))
+        SelectColumns("NR", "DATUM")
+        Dim table = C(Of DataGridView)("adgTable")
+        Drop(table, "InternalDataRowViewDragDrop")
+        Assert.Equal("{{RB_tab_INV(NR|DATUM)}}", C(Of TextBox)("tbTable").Text)
+        Dim rows = DirectCast(table.DataSource, DataTable).Rows
+        rows(1)("WIDTH") = "30"
+        Assert.Equal("{{RB_tab_INV(NR|DATUM[30])}}", C(Of TextBox)("tbTable").Text)
+
+        ' the date row offers its formats in the context menu
+        Dim needed As New DataGridViewCellContextMenuStripNeededEventArgs(table.Columns("colTabFormat").Index, 1)
+        Raise(table, "OnCellContextMenuStripNeeded", needed)
+        Dim formats = DirectCast(needed.ContextMenuStrip.Items(0), ToolStripMenuItem)
+        formats.DropDownItems(0).PerformClick()
+        Assert.Equal("{{RB_tab_INV(NR|DATUM(dd.MM.yyyy)[30])}}", C(Of TextBox)("tbTable").Text)
+
+        ' up moves the picked row, the delete column removes one
+        Raise(table, "OnCellMouseDown", New DataGridViewCellMouseEventArgs(1, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+        Raise(C(Of Button)("btnUp"), "OnClick", EventArgs.Empty)
+        Assert.Equal("{{RB_tab_INV(DATUM(dd.MM.yyyy)[30]|NR)}}", C(Of TextBox)("tbTable").Text)
+        Raise(table, "OnCellClick", New DataGridViewCellEventArgs(table.Columns("colDelete").Index, 0))
+        Assert.Equal("{{RB_tab_INV(NR)}}", C(Of TextBox)("tbTable").Text)
+        Raise(C(Of Button)("btnCopyTable"), "OnClick", EventArgs.Empty)
+        Assert.Equal("{{RB_tab_INV(NR)}}", Clipboard.GetText)
+    End Sub
+    <Fact>
+    Public Sub TemplatesAreCreatedRenamedDroppedAndDeleted()
+        Dim tree = C(Of TreeView)("tvTemplates")
+        Assert.Equal({"Alt"}, Nodes("tvTemplates"))
+        Using dlg As New ReportDialogs
+            Raise(C(Of Button)("btnNewTemplate"), "OnClick", EventArgs.Empty)
+            Assert.Equal(0, New IO.FileInfo(Tpl("Word/RB_TEMPLATE.dotx")).Length)
+            Dim node = tree.Nodes("RB_TEMPLATE.dotx")
+            Assert.True(node.IsEditing)
+            Rename(node, "Bericht")
+            Assert.True(IO.File.Exists(Tpl("Word/RB_Bericht.dotx")))
+            Assert.Equal("RB_Bericht.dotx", node.Name)
+
+            ' files dropped from the desktop are copied in; only .dotx, only RB_ ones are listed
+            Dim desk = IO.Path.Combine(TestEnv.Dir, "Desktop")
+            IO.Directory.CreateDirectory(desk)
+            For Each f In {"RB_Neu.dotx", "Sonst.dotx", "RB_Text.txt"}
+                IO.File.WriteAllText(IO.Path.Combine(desk, f), f)
+            Next
+            Dim files As New DataObject(DataFormats.FileDrop, IO.Directory.GetFiles(desk))
+            Raise(tree, "OnDragDrop", New DragEventArgs(files, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+            Assert.Equal({"RB_Alt.dotx", "RB_Bericht.dotx", "RB_Neu.dotx", "Sonst.dotx", "ZZ_Fremd.dotx", "~$RB_Alt.dotx"}, IO.Directory.GetFiles(Tpl("Word")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(x) x, StringComparer.Ordinal))
+            Assert.Equal({"Alt", "Bericht", "Neu"}, Nodes("tvTemplates").OrderBy(Function(x) x))
+
+            ' delete from the node's context menu
+            MenuClick(tree.Nodes("RB_Neu.dotx"), "Löschen")
+            Assert.False(IO.File.Exists(Tpl("Word/RB_Neu.dotx")))
+            Assert.Equal({"Alt", "Bericht"}, Nodes("tvTemplates").OrderBy(Function(x) x))
+            Assert.Equal({"Die Vorlage wurde erfolgreich gelöscht"}, dlg.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExcelTemplatesMapColumnsToSheets()
+        C(Of ComboBox)("cmbTemplateTypes").SelectedIndex = 1
+        ' Mono's combo raises no SelectedIndexChanged when its new list keeps index 0: the user picks the data set again
+        C(Of ComboBox)("cmbDataSets").SelectedIndex = 1
+        C(Of ComboBox)("cmbDataSets").SelectedIndex = 0
+        Assert.Equal({"Raumbuch", "Flächen"}, Nodes("tvDataSets"))
+        Assert.Equal({"Liste", "Vorlage"}, Nodes("tvTemplates").OrderBy(Function(x) x))
+        Dim tree = C(Of TreeView)("tvDataSets")
+        Dim tabs = C(Of TabControl)("tabExcelTables")
+
+        ' the known sheet becomes a tab with its columns; dropped columns and a dropped data set add to it
+        C(Of TreeView)("tvTemplates").SelectedNode = C(Of TreeView)("tvTemplates").Nodes("RB_Liste.xlsx")
+        Assert.Equal({"Raumbuch"}, tabs.TabPages.Cast(Of TabPage).Select(Function(t) t.Text))
+        Dim grid = tabs.TabPages(0).Controls.OfType(Of DataGridView).Single
+        SelectColumns("VON")
+        Drop(grid, "InternalDataRowViewDragDrop")
+        Assert.Equal({"RAUM", "FLAECHE", "VON"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colExcelColumnName").Value)))
+        tree.SelectedNode = tree.Nodes(1)
+        Drop(tabs, "InternalDataSetDragDrop")
+        Dim grid2 = tabs.TabPages(1).Controls.OfType(Of DataGridView).Single
+        SelectColumns("NUTZUNG")
+        Drop(grid2, "InternalDataRowViewDragDrop")
+
+        Using dlg As New ReportDialogs
+            Raise(C(Of Button)("cmdSaveExcel"), "OnClick", EventArgs.Empty)
+            Assert.Equal({"Die Vorlage wurde erfolgreich gespeichert."}, dlg.Messages)
+        End Using
+        Using p As New ExcelPackage(New IO.FileInfo(Tpl("Excel/RB_Liste.xlsx")))
+            Dim sheet = p.Workbook.Worksheets("Raumbuch")
+            Assert.Equal({"RAUM", "FLAECHE", "VON", "Raum", "Fläche", "Gültig von"}, {sheet.Cells("A1").Text, sheet.Cells("B1").Text, sheet.Cells("C1").Text, sheet.Cells("A2").Text, sheet.Cells("B2").Text, sheet.Cells("C2").Text})
+            Assert.Equal({"NUTZUNG", "Nutzung"}, {p.Workbook.Worksheets("Flächen").Cells("A1").Text, p.Workbook.Worksheets("Flächen").Cells("A2").Text})
+            Assert.Equal("bleibt", p.Workbook.Worksheets("Fremd").Cells("A1").Text)
+        End Using
+
+        ' a .xltx shows the read-only hint; "new" writes one sheet per data set node
+        C(Of TreeView)("tvTemplates").SelectedNode = C(Of TreeView)("tvTemplates").Nodes("RB_Vorlage.xltx")
+        Assert.True(C(Of Label)("lbMsgXltx").Visible)
+        Assert.False(C(Of Button)("cmdSaveExcel").Enabled)
+        Assert.Equal(0, tabs.TabPages.Count)
+        Raise(C(Of Button)("btnNewTemplate"), "OnClick", EventArgs.Empty)
+        Using p As New ExcelPackage(New IO.FileInfo(Tpl("Excel/RB_TEMPLATE.xlsx")))
+            Assert.Equal({"Raumbuch", "Flächen"}, p.Workbook.Worksheets.Select(Function(w) w.Name))
+        End Using
+    End Sub
+End Class
