@@ -14,6 +14,7 @@ work="${TMPDIR:-/tmp}/rkvview-demo"
 mkdir -p "$work"
 sed "s#DEMO_DIR#$work#g" "$here/stubs/RKVView/demo.settings" > "$work/demo.settings"
 cp "$here/stubs/RKVView/demo.rkvv" "$work/demo.rkvv"
+cp "$here/stubs/RKVView/demo.ifc" "$work/demo.ifc"
 exe="$here/stubs/RKVView/bin/Release/net48/RKVView.exe"
 if [ -n "${DISPLAY:-}" ]; then
     exec mono "$exe" "$work/demo.settings" "$work/demo.rkvv"
