@@ -23,6 +23,7 @@ Public Class IFC
     Implements IPlugIn
 
     Private Const IFCDefaultHeight As Double = 10.0 ' Meter
+    Private Const IFCDataCollector As String = "GarlaRen.IFCDataCollector" ' Empfänger der IFC Eigenschaften
     Private m_ds As ISHDataSource
     Private m_Pthread As Threading.Thread
     Private m_PluginManager As PlugInManager
@@ -348,7 +349,7 @@ Public Class IFC
         w.Add("IFCRELAGGREGATES", StepWriter.NewGlobalId, owner, "$", "$", project, StepWriter.List({site}))
         w.Add("IFCRELAGGREGATES", StepWriter.NewGlobalId, owner, "$", "$", site, StepWriter.List({building}))
 
-        'Geschoße (erste 14 Zeichen der RKV-Id) mit ihren Räumen
+        'Geschosse (erste 14 Zeichen der RKV-Id) mit ihren Räumen
         Dim storeys As New List(Of String)
         For Each floor In rooms.GroupBy(Function(b) Strings.Left(b.RKVId, 14))
             Dim storeyPlacement As String = w.Add("IFCLOCALPLACEMENT", buildingPlacement, axes)
@@ -403,11 +404,6 @@ Public Class IFC
 
         w.Save(ifcPath, userName)
     End Sub
-
-    ''' <summary>
-    ''' The receiver of the published IFC values.
-    ''' </summary>
-    Private Const IFCDataCollector As String = "GarlaRen.IFCDataCollector"
 
     ''' <summary>
     ''' Collects the entity instances of an ISO 10303-21 file and writes the file.
