@@ -21,6 +21,7 @@ Namespace RKVView
         <STAThread>
         Public Sub Main(ByVal args As String())
             If args.Length > 0 Then PropertyService.Load(args(0))
+            PlugInManager.ReportsPath = PropertyService.Get("RKVView.Core.ReportsPath", PlugInManager.ReportsPath)
             Application.EnableVisualStyles()
             AddHandler LogHandler.ErrorShown, Sub(t, msg, ex) MessageBox.Show(msg & If(ex Is Nothing, "", vbNewLine & ex.Message), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Dim host As New MainForm

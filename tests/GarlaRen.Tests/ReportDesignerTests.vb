@@ -8,8 +8,9 @@ Public Class ReportDesignerTests
     Implements IDisposable
 
     Private Const Main As String = "6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01"
-    Private ReadOnly m_Form As Form
-    Private ReadOnly m_Uc As Control
+    Private m_Form As Form
+    Private m_Uc As Control
+    Private ReadOnly m_MenuItem As ToolStripItem
 
     ''' <summary>Loads the data sets and columns, then opens the designer from the settings menu.</summary>
     Public Sub New()
@@ -36,7 +37,12 @@ Public Class ReportDesignerTests
         End Using
         TestEnv.StartGenericExtensions()
         Dim settings = TestEnv.AnnounceMainMenu().Items.OfType(Of ToolStripMenuItem).Last
-        settings.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(i) i.Text.EndsWith("mnuReportdesigner")).PerformClick()
+        m_MenuItem = settings.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(i) i.Text.EndsWith("mnuReportdesigner"))
+        Open()
+    End Sub
+
+    Private Sub Open()
+        m_MenuItem.PerformClick()
         m_Form = Application.OpenForms.OfType(Of GarlaRen.FReportDesigner).Single
         m_Uc = m_Form.Controls.Find("UcReportDesigner1", True)(0)
     End Sub
@@ -220,6 +226,77 @@ Public Class ReportDesignerTests
         Raise(C(Of Button)("btnNewTemplate"), "OnClick", EventArgs.Empty)
         Using p As New ExcelPackage(New IO.FileInfo(Tpl("Excel/RB_TEMPLATE.xlsx")))
             Assert.Equal({"Raumbuch", "Flächen"}, p.Workbook.Worksheets.Select(Function(w) w.Name))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StringRules()
+        ' the format list follows the data type; an empty format writes no parentheses
+        SelectColumns("FLAECHE")
+        Assert.Equal(7, C(Of ComboBox)("cmbFormat").Items.Count)
+        Assert.Equal("{{FLAECHE(#,###.##)}}", C(Of TextBox)("tbSingleField").Text)
+        SelectColumns("RAUM")
+        Assert.Equal({"", "'Beispieltext' @_"}, C(Of ComboBox)("cmbFormat").Items.Cast(Of String))
+        Assert.Equal("{{RAUM}}", C(Of TextBox)("tbSingleField").Text)
+        ' mixed types: no format; the separator joins
+        C(Of ComboBox)("cmbSeparator").SelectedIndex = 2
+        SelectColumns("RAUM", "BIS")
+        Assert.False(C(Of ComboBox)("cmbFormat").Enabled)
+        Assert.Equal("{{RAUM}}/{{BIS}}", C(Of TextBox)("tbSingleField").Text)
+
+        ' a width that is no number replaces the table string by the error text; text rows get no format menu
+        Dim tree = C(Of TreeView)("tvDataSets")
+        SelectColumns() ' Mono's grid would keep rows of the old filter selected
+        tree.SelectedNode = tree.Nodes(1)
+        SelectColumns("NR")
+        Dim table = C(Of DataGridView)("adgTable")
+        Drop(table, "InternalDataRowViewDragDrop")
+        Dim row = DirectCast(table.DataSource, DataTable).Rows(0)
+        row("WIDTH") = "breit"
+        Assert.Equal("Beheben Sie Bitte zuerst die Fehler.", C(Of TextBox)("tbTable").Text)
+        row("WIDTH") = "12"
+        Assert.Equal("{{RB_tab_INV(NR[12])}}", C(Of TextBox)("tbTable").Text)
+        Dim needed As New DataGridViewCellContextMenuStripNeededEventArgs(table.Columns("colTabFormat").Index, 0)
+        Raise(table, "OnCellContextMenuStripNeeded", needed)
+        Assert.Null(needed.ContextMenuStrip)
+    End Sub
+
+    <Fact>
+    Public Sub TemplateRenameRefusalsAndOpen()
+        Dim tree = C(Of TreeView)("tvTemplates")
+        Using dlg As New ReportDialogs
+            MenuClick(tree.Nodes("RB_Alt.dotx"), "Umbenennen")
+            Rename(tree.Nodes("RB_Alt.dotx"), "a/b")
+            Raise(C(Of Button)("btnNewTemplate"), "OnClick", EventArgs.Empty)
+            Rename(tree.Nodes("RB_TEMPLATE.dotx"), "Alt")
+            IO.File.Delete(Tpl("Word/RB_TEMPLATE.dotx"))
+            MenuClick(tree.Nodes("RB_TEMPLATE.dotx"), "Umbenennen")
+            Rename(tree.Nodes("RB_TEMPLATE.dotx"), "Neu")
+            Assert.Equal({"Der neue Name enthält ein ungültiges Zeichen.",
+                          "Die Datei kann nicht umbenannt werden, da eine Datei mit dem selben Dateinamen bereits existiert.",
+                          "Die Datei existiert nicht mehr."}, dlg.Messages)
+            Assert.Equal({"Alt", "TEMPLATE"}, Nodes("tvTemplates"))
+            Assert.Equal({"RB_Alt.dotx", "ZZ_Fremd.dotx", "~$RB_Alt.dotx"}, IO.Directory.GetFiles(Tpl("Word")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(x) x, StringComparer.Ordinal))
+
+            ' without a registered edit command "Öffnen" is only logged; with one it runs
+            MenuClick(tree.Nodes("RB_Alt.dotx"), "Öffnen")
+            Dim opened = IO.Path.Combine(TestEnv.Dir, "geoeffnet.dotx")
+            Try
+                Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".dotx").SetValue("", "GarlaRenTest.Vorlage")
+                Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("GarlaRenTest.Vorlage\shell\Edit\command").SetValue("", """/bin/cp"" ""%1"" """ & opened & """")
+                m_Form.Dispose()
+                Open()
+                MenuClick(C(Of TreeView)("tvTemplates").Nodes("RB_Alt.dotx"), "Öffnen")
+                Dim until = Now.AddSeconds(10)
+                While Not IO.File.Exists(opened) AndAlso Now < until
+                    Threading.Thread.Sleep(50)
+                End While
+                Assert.True(IO.File.Exists(opened))
+            Finally
+                Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(".dotx", False)
+                Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("GarlaRenTest.Vorlage", False)
+            End Try
+            Assert.Equal(3, dlg.Messages.Count)
         End Using
     End Sub
 End Class
