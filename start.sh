@@ -15,6 +15,9 @@ mkdir -p "$work"
 sed "s#DEMO_DIR#$work#g" "$here/stubs/RKVView/demo.settings" > "$work/demo.settings"
 cp "$here/stubs/RKVView/demo.rkvv" "$work/demo.rkvv"
 cp "$here/stubs/RKVView/demo.ifc" "$work/demo.ifc"
+# reports folder: the demo reports, and the template folders of the report designer
+mkdir -p "$work/Reports/Word" "$work/Reports/Excel"
+cp "$here"/stubs/RKVView/Reports/*.sql "$work/Reports/"
 exe="$here/stubs/RKVView/bin/Release/net48/RKVView.exe"
 if [ -n "${DISPLAY:-}" ]; then
     exec mono "$exe" "$work/demo.settings" "$work/demo.rkvv"
