@@ -6,6 +6,7 @@ Public Class ReportDialogs
     Implements IDisposable
 
     Private ReadOnly m_Timer As New Timer With {.Interval = 50}
+    Private ReadOnly m_Answered As New HashSet(Of Form)
     ''' <summary>The texts of the message boxes answered so far.</summary>
     Public ReadOnly Property Messages As New List(Of String)
     ''' <summary>The button a message box is answered with.</summary>
@@ -22,18 +23,25 @@ Public Class ReportDialogs
         Return c.Controls.OfType(Of Button).Concat(c.Controls.Cast(Of Control).SelectMany(Function(x) Buttons(x)))
     End Function
 
+    ''' <summary>
+    ''' Answers each modal window once. The click is posted, so that the tick ends first and the
+    ''' timer can answer a window the click opens (the overwrite question of a save dialog).
+    ''' </summary>
     Private Sub Tick(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToList
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not m_Answered.Contains(x)).ToList
+            m_Answered.Add(f)
             Dim text As FieldInfo = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim button As Button
             If text IsNot Nothing Then
                 Messages.Add(CStr(text.GetValue(f)))
-                Buttons(f).First(Function(b) b.Text = Answer OrElse Answer = "OK" AndAlso b.Text = "OK").PerformClick()
+                button = Buttons(f).First(Function(b) b.Text = Answer)
             ElseIf FileName Is Nothing Then
-                Buttons(f).First(Function(b) b.Text = "Cancel").PerformClick()
+                button = Buttons(f).First(Function(b) b.Text = "Cancel")
             Else
                 f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
-                Buttons(f).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+                button = Buttons(f).First(Function(b) b.Text = "Save" OrElse b.Text = "Open")
             End If
+            f.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
         Next
     End Sub
 
