@@ -7,7 +7,6 @@ Imports OfficeOpenXml
 Public Class ReportDesignerTests
     Implements IDisposable
 
-    Private Const Main As String = "6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01"
     Private m_Form As Form
     Private m_Uc As Control
     Private ReadOnly m_MenuItem As ToolStripItem
@@ -15,16 +14,13 @@ Public Class ReportDesignerTests
     ''' <summary>Loads the data sets and columns, then opens the designer from the settings menu.</summary>
     Public Sub New()
         TestEnv.Reset({"ReportDesigner:rw"})
-        TestEnv.Exec("INSERT INTO t_report_datasets VALUES ('" & Main & "', 'RB', 'Raumbuch', NULL), " &
-                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'RB_tab_INV', 'Inventar', '" & Main & "'), " &
-                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a03', 'RB_FL', 'Flächen', '" & Main & "'), " &
-                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a04', 'ZZ', 'Zähler', NULL)")
-        TestEnv.Exec("INSERT INTO rkvview.t_universe_columns VALUES " &
-                     "('" & Main & "', 'RAUM', 'Raumname', 'Raum', 'RAUM', 'txt'), ('" & Main & "', 'FLAECHE', 'Fläche', 'Raum', 'FLAECHE', 'dez'), " &
-                     "('" & Main & "', 'VON', 'Gültig von', 'Raum', 'VON', 'dat'), ('" & Main & "', 'BIS', 'Gültig bis', 'Raum', 'BIS', 'dat'), " &
-                     "('" & Main & "', 'INV', 'Inventar', 'Raum', 'INV', 'tab'), " &
-                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'NR', 'Nummer', 'Inventar', 'NR', 'txt'), ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'DATUM', 'Datum', 'Inventar', 'DATUM', 'dat'), " &
-                     "('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a03', 'NUTZUNG', 'Nutzung', 'Flächen', 'NUTZUNG', 'txt')")
+        ' data sets: RB with a Word ("_tab_") and an Excel sub data set, and ZZ; the columns of each
+        For Each d In {"1|RB|Raumbuch|NULL", "2|RB_tab_INV|Inventar|'" & Id(1) & "'", "3|RB_FL|Flächen|'" & Id(1) & "'", "4|ZZ|Zähler|NULL"}
+            TestEnv.Exec(String.Format("INSERT INTO t_report_datasets VALUES ('{0}', '{1}', '{2}', {3})", Id(CInt(d.Split("|"c)(0))), d.Split("|"c)(1), d.Split("|"c)(2), d.Split("|"c)(3)))
+        Next
+        For Each u In {"1|RAUM|Raumname|txt", "1|FLAECHE|Fläche|dez", "1|VON|Gültig von|dat", "1|BIS|Gültig bis|dat", "1|INV|Inventar|tab", "2|NR|Nummer|txt", "2|DATUM|Datum|dat", "3|NUTZUNG|Nutzung|txt"}
+            TestEnv.Exec(String.Format("INSERT INTO rkvview.t_universe_columns VALUES ('{0}', '{1}', '{2}', 'Quelle', '{1}', '{3}')", Id(CInt(u.Split("|"c)(0))), u.Split("|"c)(1), u.Split("|"c)(2), u.Split("|"c)(3)))
+        Next
         ' templates: RB_ files of the data set, one of another data set, an Office temp file
         For Each f In {"Word/RB_Alt.dotx", "Word/ZZ_Fremd.dotx", "Word/~$RB_Alt.dotx", "Excel/RB_Vorlage.xltx"}
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Tpl(f)))
@@ -46,6 +42,10 @@ Public Class ReportDesignerTests
         m_Form = Application.OpenForms.OfType(Of GarlaRen.FReportDesigner).Single
         m_Uc = m_Form.Controls.Find("UcReportDesigner1", True)(0)
     End Sub
+
+    Private Shared Function Id(ByVal n As Integer) As String
+        Return "6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a0" & n
+    End Function
 
     Private Shared Function Tpl(ByVal name As String) As String
         Return IO.Path.Combine(PlugInManager.ReportsPath, name)
@@ -212,10 +212,10 @@ Public Class ReportDesignerTests
             Assert.Equal({"Die Vorlage wurde erfolgreich gespeichert."}, dlg.Messages)
         End Using
         Using p As New ExcelPackage(New IO.FileInfo(Tpl("Excel/RB_Liste.xlsx")))
-            Dim sheet = p.Workbook.Worksheets("Raumbuch")
-            Assert.Equal({"RAUM", "FLAECHE", "VON", "Raum", "Fläche", "Gültig von"}, {sheet.Cells("A1").Text, sheet.Cells("B1").Text, sheet.Cells("C1").Text, sheet.Cells("A2").Text, sheet.Cells("B2").Text, sheet.Cells("C2").Text})
-            Assert.Equal({"NUTZUNG", "Nutzung"}, {p.Workbook.Worksheets("Flächen").Cells("A1").Text, p.Workbook.Worksheets("Flächen").Cells("A2").Text})
-            Assert.Equal("bleibt", p.Workbook.Worksheets("Fremd").Cells("A1").Text)
+            Dim ws = p.Workbook.Worksheets
+            Assert.Equal({"RAUM", "FLAECHE", "VON", "Raum", "Fläche", "Gültig von"}, ws("Raumbuch").Cells("A1:C2").Select(Function(c) c.Text))
+            Assert.Equal({"NUTZUNG", "Nutzung"}, ws("Flächen").Cells("A1:A2").Select(Function(c) c.Text))
+            Assert.Equal("bleibt", ws("Fremd").Cells("A1").Text)
         End Using
 
         ' a .xltx shows the read-only hint; "new" writes one sheet per data set node
