@@ -24,6 +24,7 @@ Namespace RKVView
             PlugInManager.ReportsPath = PropertyService.Get("RKVView.Core.ReportsPath", PlugInManager.ReportsPath)
             Application.EnableVisualStyles()
             AddHandler LogHandler.ErrorShown, Sub(t, msg, ex) MessageBox.Show(msg & If(ex Is Nothing, "", vbNewLine & ex.Message), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            AddHandler Application.ThreadException, Sub(o, e) LogHandler.ShowError(GetType(Program), "Unbehandelter Fehler.", e.Exception)
             Dim host As New MainForm
             If args.Length > 1 Then host.OpenDrawing(args(1))
             Application.Run(host)
