@@ -257,6 +257,7 @@ Public Class ApplixAssets
                 LogHandler.LogDebug(GetType(ApplixAssets), "Publish ApplixAssets Mode2 (lrg_zimmer), Records: " & qr.Rows.Count)
 
                 isInit = True
+                i = 0
                 changeSet = New Dictionary(Of String, PropertyValue)
                 For Each row As DataRow In qr.Rows
                     Dim roomId As String = row("rkv_id")

@@ -150,16 +150,37 @@ Namespace ISH.PlugInLib
             RaiseEvent ExtensionPointChangedEvent(Me, New ExtensionPointChangedEventArgs(name, extensionPoint))
         End Sub
 
+        ''' <summary>The value sets as each sender published them: receiver, key and sender (tab-separated) to a copy of the set.</summary>
+        Private ReadOnly m_Sets As New Dictionary(Of String, Dictionary(Of String, PropertyValue))
+
         ''' <summary>
-        ''' Hands the data to every loaded plug-in, keeps it per receiver and key (Nothing as data
-        ''' withdraws the key) and then tells every plug-in that the collected data changed.
+        ''' Hands the data to every loaded plug-in, keeps it per receiver and key and then tells
+        ''' every plug-in that the collected data changed. A value set is kept per sender as a copy
+        ''' (publishers may clear or reuse theirs) and CollectedData holds the union of the senders'
+        ''' sets for that receiver and key; Nothing as data withdraws the sender's set (the key
+        ''' when no set is left).
         ''' </summary>
         Public Sub PublishInformation(ByVal Receiver As String, ByVal Sender As String, ByVal Key As String, ByVal Data As Object)
             SyncLock m_Lock
                 If Key IsNot Nothing Then
                     If Not CollectedData.ContainsKey(Receiver) Then CollectedData(Receiver) = New Dictionary(Of String, Object)
-                    If Data Is Nothing Then
-                        CollectedData(Receiver).Remove(Key)
+                    Dim prefix As String = Receiver & vbTab & Key & vbTab
+                    If Data Is Nothing OrElse TypeOf Data Is Dictionary(Of String, PropertyValue) Then
+                        If Data Is Nothing Then
+                            m_Sets.Remove(prefix & Sender)
+                        Else
+                            m_Sets(prefix & Sender) = New Dictionary(Of String, PropertyValue)(DirectCast(Data, Dictionary(Of String, PropertyValue)))
+                        End If
+                        Dim sets = m_Sets.Where(Function(kv) kv.Key.StartsWith(prefix)).Select(Function(kv) kv.Value).ToList
+                        If sets.Count = 0 Then
+                            CollectedData(Receiver).Remove(Key)
+                        Else
+                            Dim union As New Dictionary(Of String, PropertyValue)
+                            For Each kv In sets.SelectMany(Function(d) d)
+                                union(kv.Key) = kv.Value
+                            Next
+                            CollectedData(Receiver)(Key) = union
+                        End If
                     Else
                         CollectedData(Receiver)(Key) = Data
                     End If

@@ -56,6 +56,7 @@ Namespace ISH.Security
     Public Class SecurityProvider
         Private m_User As Secure.Interface.IUser
         Private m_UserLoaded As Boolean
+        Private ReadOnly m_UserLock As New Object
 
         Private ReadOnly Property DataSource As ISHDataSource
             Get
@@ -65,17 +66,20 @@ Namespace ISH.Security
 
         Public ReadOnly Property CurrentUser As Secure.Interface.IUser
             Get
-                If Not m_UserLoaded Then
-                    m_UserLoaded = True
-                    Dim id As Integer = PropertyService.Get(Of Integer)("RKVView.Security.UserId", 0)
-                    Dim ds As ISHDataSource = DataSource
-                    Dim dt As DataTable = ds.RunQuery("select ID, Name, EMail from ixUser where ID = @id", {ds.GetNewParameter("@id", id)})
-                    If dt IsNot Nothing AndAlso dt.Rows.Count = 1 Then
-                        Dim r As DataRow = dt.Rows(0)
-                        m_User = New Secure.Interface.User(CInt(r("ID")), Convert.ToString(r("Name")), Convert.ToString(r("EMail")))
+                ' the publishers ask from several worker threads at once: one loads, the others wait
+                SyncLock m_UserLock
+                    If Not m_UserLoaded Then
+                        m_UserLoaded = True
+                        Dim id As Integer = PropertyService.Get(Of Integer)("RKVView.Security.UserId", 0)
+                        Dim ds As ISHDataSource = DataSource
+                        Dim dt As DataTable = ds.RunQuery("select ID, Name, EMail from ixUser where ID = @id", {ds.GetNewParameter("@id", id)})
+                        If dt IsNot Nothing AndAlso dt.Rows.Count = 1 Then
+                            Dim r As DataRow = dt.Rows(0)
+                            m_User = New Secure.Interface.User(CInt(r("ID")), Convert.ToString(r("Name")), Convert.ToString(r("EMail")))
+                        End If
                     End If
-                End If
-                Return m_User
+                    Return m_User
+                End SyncLock
             End Get
         End Property
 
