@@ -2,7 +2,8 @@
 ' it), which is not to be had. The current user is the ixUser row whose ID the setting
 ' RKVView.Security.UserId names; rights come from the table rkvview.t_rights
 ' (user_id, policy, project, allow_read, allow_write, group_level): no row means no rights, a row
-' without project applies everywhere, a row with a project applies to the ids starting with it.
+' without project applies everywhere, a row with a project applies to the ids starting with it
+' and there decides in place of the rows with a shorter or no project (the most specific rows win).
 Imports ISH.XMLStructure
 
 Namespace Secure.Interface
@@ -117,9 +118,12 @@ Namespace ISH.Security
         Private Shared Function Resolve(ByVal name As String, ByVal dt As DataTable, ByVal id As String) As Secure.Interface.SecurityPolicy
             Dim read As Boolean, write As Boolean, level As Integer
             If dt IsNot Nothing Then
+                Dim applies As Func(Of String, Boolean) = Function(project As String) project = "" OrElse (id IsNot Nothing AndAlso id.Trim("'"c).StartsWith(project))
+                Dim projects = dt.Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r("project")), "", CStr(r("project"))))
+                Dim longest As Integer = projects.Where(applies).Select(Function(p) p.Length).DefaultIfEmpty(0).Max
                 For Each r As DataRow In dt.Rows
                     Dim project As String = If(IsDBNull(r("project")), "", CStr(r("project")))
-                    If project <> "" AndAlso (id Is Nothing OrElse Not id.Trim("'"c).StartsWith(project)) Then Continue For
+                    If Not applies(project) OrElse project.Length <> longest Then Continue For
                     read = read OrElse CBool(r("allow_read"))
                     write = write OrElse CBool(r("allow_write"))
                     level = Math.Max(level, CInt(r("group_level")))

@@ -341,7 +341,7 @@ Namespace RKVView
         Private Sub ShowGoTo()
             GoTo_.Items.Clear()
             If m_Result Is Nothing OrElse Results.CurrentRow Is Nothing OrElse Results.CurrentRow.Index >= m_Result.Entries.Count Then Return
-            GoTo_.Items.AddRange(m_Result.Entries(Results.CurrentRow.Index).AttachedObjects)
+            GoTo_.Items.AddRange(m_Result.Entries(Results.CurrentRow.Index).AttachedObjects.Where(Function(a) a IsNot Nothing).ToArray)
             If GoTo_.Items.Count > 0 Then GoTo_.SelectedIndex = 0
         End Sub
     End Class
