@@ -125,7 +125,14 @@ Namespace RKVView
         ''' <summary>Creates the plug-in classes of GarlaRen.dll, hands them the manager and announces the extension points.</summary>
         Private Sub LoadPlugIns()
             Dim asm As Assembly = Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GarlaRen.dll"))
-            For Each t As Type In asm.GetExportedTypes
+            ' Types that name WPF (which Mono lacks) can't load; the others are the plug-ins.
+            Dim types As Type()
+            Try
+                types = asm.GetExportedTypes
+            Catch ex As ReflectionTypeLoadException
+                types = ex.Types.Where(Function(x) x IsNot Nothing AndAlso x.IsPublic).ToArray
+            End Try
+            For Each t As Type In types
                 If t.GetCustomAttributes(GetType(PlugInInfoAttribute), False).Length = 0 OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
                 If Not GetType(IPlugIn).IsAssignableFrom(t) Then Continue For
                 Dim p As IPlugIn = CType(Activator.CreateInstance(t), IPlugIn)
