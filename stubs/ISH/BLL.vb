@@ -105,7 +105,7 @@ Namespace ISH.BLL
         End Function
 
         Public Shared Sub SetPlanUbernahmeFreigegeben(ByVal ds As ISHDataSource, ByVal uebernahmeId As Integer)
-            ds.ExcecuteNonQuery("update rkvview.t_plan_uebernahme set freigegeben = true where autoid = @id", {ds.GetNewParameter("@id", uebernahmeId)})
+            ds.ExcecuteNonQuery("update rkvview.t_plan_uebernahme set freigegeben = @date where autoid = @id", {ds.GetNewParameter("@date", Now), ds.GetNewParameter("@id", uebernahmeId)})
         End Sub
     End Class
 

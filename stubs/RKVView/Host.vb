@@ -23,6 +23,8 @@ Namespace RKVView
             If args.Length > 0 Then PropertyService.Load(args(0))
             Application.EnableVisualStyles()
             AddHandler LogHandler.ErrorShown, Sub(t, msg, ex) MessageBox.Show(msg & If(ex Is Nothing, "", vbNewLine & ex.Message), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            ' An error a click leaves unhandled is shown, and the host keeps running.
+            AddHandler Application.ThreadException, Sub(s, e) LogHandler.ShowError(GetType(Program), "Fehler", e.Exception)
             Dim host As New MainForm
             If args.Length > 1 Then host.OpenDrawing(args(1))
             Application.Run(host)

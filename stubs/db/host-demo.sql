@@ -23,3 +23,16 @@ INSERT INTO rkvview.t_resources (reskey, lang, text) VALUES
     ('GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuRaumbuchBericht', 'de-AT', 'Raumbuch Bericht'),
     ('GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl', 'de-AT', 'Inventarvergleich'),
     ('GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste', 'de-AT', 'Raumliste exportieren');
+
+-- Plan transfers of the demo property: one released and carried over, one waiting.
+INSERT INTO rkvview.t_plan_uebernahme (autoid, crdat, plan, freigegeben, uebertragen) VALUES
+    (1, '2024-03-04 09:15', '000117-001-001 EG.dwg', '2024-03-05 10:00', '2024-03-05 10:05'),
+    (2, '2024-04-11 14:30', '000117-001-002 OG1.dwg', NULL, NULL);
+SELECT setval('rkvview.t_plan_uebernahme_autoid_seq', 2);
+
+INSERT INTO rkvview.t_plan_changes (uebernahme_id, rkv_id, ueb_user, source, date_ueb, area_new, area_changed, area_deleted) VALUES
+    (1, '000117-001-001-001-001', 'mhuber', 'AutoCAD', '2024-03-04 09:15', false, true, false),
+    (1, '000117-001-001-001-002', 'mhuber', 'AutoCAD', '2024-03-04 09:15', true, false, false),
+    (2, '000117-001-002-001-001', 'akern', 'AutoCAD', '2024-04-11 14:30', false, true, false),
+    (2, '000117-001-002-001-002', 'akern', 'IFC', '2024-04-11 14:31', false, false, true),
+    (2, '000117-001-002-001-003', 'mhuber', 'IFC', '2024-04-11 14:31', true, false, false);

@@ -31,13 +31,14 @@ CREATE TABLE rkvview.t_termine (
     mail    varchar(200)
 );
 
--- FMDwgChange: plan transfers and their changes.
+-- FMDwgChange: plan transfers and their changes. FREIGEGEBEN and UEBERTRAGEN hold when the
+-- transfer was released and carried over (null = not yet), as the review filters them.
 CREATE TABLE rkvview.t_plan_uebernahme (
     autoid      serial PRIMARY KEY,
     crdat       timestamp NOT NULL DEFAULT now(),
     plan        varchar(200),
-    freigegeben boolean NOT NULL DEFAULT false,
-    uebertragen boolean NOT NULL DEFAULT false
+    freigegeben timestamp,
+    uebertragen timestamp
 );
 
 CREATE TABLE rkvview.t_plan_changes (
