@@ -104,7 +104,7 @@ Namespace ISH
         End Sub
     End Class
 
-    ''' <summary>The host's property panel grid: a PropertyGridEx with the grid's value-changed event and refresh hook.</summary>
+    ''' <summary>The host's property panel grid: a PropertyGridEx with the grid's value-changed event, refresh hook and the properties' value UI items.</summary>
     Public Class ISHPropertyGrid
         Inherits UserControl
 
@@ -135,6 +135,26 @@ Namespace ISH
             AddHandler PropertyGrid.PropertyValueChanged, Sub(s, e)
                                                              RaiseEvent PropertyValueChanged(Me, New ISHPropertyValueChangedEventArgs(e.ChangedItem.PropertyDescriptor.Name, e.ChangedItem.Value, e.OldValue))
                                                          End Sub
+            ' The selected property's value UI items (which the Mono grid does not draw) are offered in its context menu.
+            Dim menu As New ContextMenuStrip
+            AddHandler menu.Opening, Sub(s, e)
+                                         menu.Items.Clear()
+                                         Dim pd = TryCast(PropertyGrid.SelectedGridItem?.PropertyDescriptor, ISH.XMLStructure.ISHTypeDescriptor.cISHProperty)
+                                         If pd IsNot Nothing Then
+                                             For Each item As PropertyValueUIItem In pd.PropertyValueUIItems
+                                                 menu.Items.Add(item.ToolTip, item.Image, Sub() item.InvokeHandler.Invoke(Nothing, pd, item))
+                                             Next
+                                         End If
+                                         e.Cancel = menu.Items.Count = 0
+                                     End Sub
+            SetMenu(PropertyGrid, menu)
+        End Sub
+
+        Private Shared Sub SetMenu(ByVal c As Control, ByVal menu As ContextMenuStrip)
+            c.ContextMenuStrip = menu
+            For Each child As Control In c.Controls
+                SetMenu(child, menu)
+            Next
         End Sub
 
         Public Property SelectedObject As Object
@@ -145,15 +165,6 @@ Namespace ISH
                 PropertyGrid.SelectedObject = value
             End Set
         End Property
-
-        ''' <summary>Sets a property's value through the grid, as an edit by the user does.</summary>
-        Public Sub EditValue(ByVal propertyName As String, ByVal value As Object)
-            Dim td As ICustomTypeDescriptor = TryCast(SelectedObject, ICustomTypeDescriptor)
-            Dim pd As PropertyDescriptor = If(td IsNot Nothing, td.GetProperties().Find(propertyName, False), TypeDescriptor.GetProperties(SelectedObject).Find(propertyName, False))
-            Dim old As Object = pd.GetValue(SelectedObject)
-            pd.SetValue(SelectedObject, value)
-            RaiseEvent PropertyValueChanged(Me, New ISHPropertyValueChangedEventArgs(propertyName, value, old))
-        End Sub
     End Class
 
 End Namespace

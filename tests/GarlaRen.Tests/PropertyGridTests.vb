@@ -110,7 +110,10 @@ Public Class PropertyGridTests
     Public Sub EditWritesEverySelectedRoomIntoTheDrawing()
         StartHost({}, "A|Empfang|Nutzung=Büro;Fläche=24", "B|Lager|Nutzung=Lager;Fläche=16", "C|Flur|Nutzung=Flur;Fläche=9")
         SelectRooms("A", "B")
-        Inner(Grid).EditValue("Fläche", "20")
+        ' the value typed into the grid row (Mono's grid entry takes it as below)
+        Dim row As GridItem = Inner(Grid).PropertyGrid.RootGridEntry.Children(0).GridItems.Cast(Of GridItem).First(Function(g) g.Label = "Fläche")
+        Dim setValue = row.GetType.GetMethod("SetValue", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, {GetType(Object), GetType(String).MakeByRefType}, Nothing)
+        Assert.True(CBool(setValue.Invoke(row, {"20", Nothing})))
         Dim saved = XMLDoc.Load(XMLDoc.CurrentXMLDoc.XMLPath).GraphDoc.Elements.Cast(Of ISHGBase).ToDictionary(Function(b) b.RKVId, Function(b) DirectCast(b.AttachedObjects, ISHGraphNode).ThemeFieldValues("Fläche"))
         Assert.Equal(New Dictionary(Of String, Object) From {{"A", "20"}, {"B", "20"}, {"C", "9"}}, saved)
     End Sub
