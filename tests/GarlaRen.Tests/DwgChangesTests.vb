@@ -43,6 +43,16 @@ Public Class DwgChangesTests
     End Function
 
     <Fact>
+    Public Sub MenuButtonFollowsTheSetting()
+        For Each shown As Boolean In {True, False}
+            TestEnv.Reset({}, "RKVView.Core.ShowDWGChanges = " & shown.ToString)
+            TestEnv.StartGenericExtensions()
+            Dim texts = TestEnv.AnnounceMainMenu().Items.Cast(Of ToolStripItem).Select(Function(i) i.Text)
+            Assert.Equal(shown, texts.Contains("Übernahme-Änderungen"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub TransferListLoadsNewestFirst()
         Dim vm As New GarlaRen.DwgChangesViewModel(Start())
         Assert.Equal({"2", "1"}, Ids(vm.PlanUebernahme, "AUTOID"))
