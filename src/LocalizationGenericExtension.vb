@@ -18,7 +18,7 @@ Public Class LocalizationGenericExtension
 
     #Region "CrystallReports\MainPlugIn.vb"
     Public Const ToolStripDropDownItem__mnuRaumbuchBericht As String = "GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuRaumbuchBericht"
-    Public Const ToolStripDropDownItem__mnuRBIInventarVergl As String = "GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl"
-    Public Const ToolStripDropDownItem__mnuRBIRaumliste As String = "GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste"
+    Public Const ToolStripDropDownItem__mnuVELDALIXInventarVergl As String = "GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl"
+    Public Const ToolStripDropDownItem__mnuVELDALIXRaumliste As String = "GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste"
 #End Region
 End Class

@@ -191,6 +191,12 @@ INSERT INTO t_fm_sysmsg (id, subject, msg, category, from_user, start_date, stat
     (2, 'Wartung', 'Am Freitag ist das System ab 18 Uhr nicht erreichbar.', 'Wartung', 1, localtimestamp - interval '2 hours', 10, NULL, '2', NULL, 1, localtimestamp - interval '2 hours', 1, localtimestamp - interval '2 hours'),
     (3, 'Alte Meldung', 'Diese Meldung ist gelöscht.', 'Info', 1, localtimestamp - interval '30 days', 20, '1,2', NULL, NULL, 1, localtimestamp - interval '30 days', 1, localtimestamp - interval '30 days');
 
+-- The demo user is in the FM group and in the DOX group; message 4 reaches him through the DOX group.
+INSERT INTO ixusergroup (user_id, group_id) VALUES (1, 2), (2, 1);
+INSERT INTO torterio_dox.groupusers (group_id, user_id) VALUES (1, 1);
+INSERT INTO t_fm_sysmsg (id, subject, msg, category, from_user, start_date, state, users, groups, doxgroups, cruid, crdat, chuid, chdat) VALUES
+    (4, 'Dokumente', 'Die Vorlagen für Mietverträge sind neu abgelegt.', 'Info', 2, localtimestamp - interval '3 hours', 10, NULL, NULL, '1', 2, localtimestamp - interval '3 hours', 2, localtimestamp - interval '3 hours');
+
 INSERT INTO t_report_datasets (id, dataset_name, display_name, parent_dataset_id) VALUES
     ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01', 'FM_LIEG_T_Raumbuch', 'Raumbuch', NULL),
     ('6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a02', 'FM_LIEG_T_Raumbuch_tab_Inventar', 'Raumbuch Inventar', '6f1c2a9e-0b1d-4c51-9a47-3d2f0c8b1a01'),

@@ -373,6 +373,20 @@ CREATE TABLE torterio_dox.groups (
     description varchar(500)
 );
 
+-- Group memberships: users in ixGroup groups and in groups of the document system.
+-- DBLayerSYSMSG (messages addressed through GROUPS or DOXGROUPS).
+CREATE TABLE ixusergroup (
+    user_id  integer NOT NULL,
+    group_id integer NOT NULL,
+    PRIMARY KEY (user_id, group_id)
+);
+
+CREATE TABLE torterio_dox.groupusers (
+    group_id integer NOT NULL,
+    user_id  integer NOT NULL,
+    PRIMARY KEY (group_id, user_id)
+);
+
 -- Report data sets. ucReportDesigner.LoadDataSets (ID and PARENT_DATASET_ID read as Guid).
 CREATE TABLE t_report_datasets (
     id                uuid PRIMARY KEY,
