@@ -125,7 +125,14 @@ Namespace RKVView
         ''' <summary>Creates the plug-in classes of GarlaRen.dll, hands them the manager and announces the extension points.</summary>
         Private Sub LoadPlugIns()
             Dim asm As Assembly = Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GarlaRen.dll"))
-            For Each t As Type In asm.GetExportedTypes
+            Dim types As Type()
+            Try
+                types = asm.GetExportedTypes
+            Catch ex As ReflectionTypeLoadException
+                ' Types built on WPF classes don't load under Mono; the others do.
+                types = ex.Types.Where(Function(x) x IsNot Nothing AndAlso x.IsPublic).ToArray
+            End Try
+            For Each t As Type In types
                 If t.GetCustomAttributes(GetType(PlugInInfoAttribute), False).Length = 0 OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
                 If Not GetType(IPlugIn).IsAssignableFrom(t) Then Continue For
                 Dim p As IPlugIn = CType(Activator.CreateInstance(t), IPlugIn)
