@@ -7,6 +7,30 @@ Namespace ISH
 
     Public Class ISH_DataGridView
         Inherits DataGridView
+
+        ''' <summary>
+        ''' A row begun in the new-row line becomes a new row of the bound list, and the current
+        ''' cell moves into it (Mono's grid swaps the line for the list's row while its current
+        ''' cell still sits in the line, and loses its place).
+        ''' </summary>
+        Protected Overrides Sub OnUserAddedRow(ByVal e As DataGridViewRowEventArgs)
+            Dim cm As CurrencyManager = If(DataSource Is Nothing, Nothing, TryCast(BindingContext(DataSource, DataMember), CurrencyManager))
+            Dim column As Integer = CurrentCellAddress.X
+            If cm Is Nothing OrElse column < 0 Then
+                MyBase.OnUserAddedRow(e)
+                Return
+            End If
+            CurrentCell = Nothing
+            cm.AddNew()
+            CurrentCell = Rows(cm.Position).Cells(column)
+        End Sub
+
+        ''' <summary>Leaving the grid (for a button or a dialog) commits the row being edited to the bound list.</summary>
+        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+            MyBase.OnLeave(e)
+            Dim cm As CurrencyManager = If(DataSource Is Nothing, Nothing, TryCast(BindingContext(DataSource, DataMember), CurrencyManager))
+            If cm IsNot Nothing AndAlso EndEdit() Then cm.EndCurrentEdit()
+        End Sub
     End Class
 
     Public Class ISH_ListView
@@ -26,12 +50,41 @@ Namespace ISH
         End Sub
     End Class
 
-    ''' <summary>A check-box column whose cells keep their value type (no three-state).</summary>
+    ''' <summary>
+    ''' A check-box column whose cells keep their value type (no three-state): a tick writes
+    ''' TrueValue, an untick FalseValue, and a value equal to TrueValue shows as ticked.
+    ''' </summary>
     Public Class DataGridViewFixedCheckBoxColumn
         Inherits DataGridViewCheckBoxColumn
         Public Sub New()
+            CellTemplate = New DataGridViewFixedCheckBoxCell
             ThreeState = False
         End Sub
+    End Class
+
+    Public Class DataGridViewFixedCheckBoxCell
+        Inherits DataGridViewCheckBoxCell
+
+        Private ReadOnly Property Column As DataGridViewCheckBoxColumn
+            Get
+                Return TryCast(OwningColumn, DataGridViewCheckBoxColumn)
+            End Get
+        End Property
+
+        ''' <summary>The value held, as the tick it stands for (Mono's cell draws only True and False).</summary>
+        Protected Overrides Function GetValue(ByVal rowIndex As Integer) As Object
+            Dim v As Object = MyBase.GetValue(rowIndex)
+            If Column Is Nothing OrElse Column.TrueValue Is Nothing OrElse v Is Nothing OrElse IsDBNull(v) OrElse TypeOf v Is Boolean Then Return v
+            Return Convert.ToString(v) = Convert.ToString(Convert.ChangeType(Column.TrueValue, v.GetType))
+        End Function
+
+        ''' <summary>A tick as the value it writes: TrueValue or FalseValue.</summary>
+        Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
+            If Column IsNot Nothing AndAlso Column.TrueValue IsNot Nothing AndAlso TypeOf formattedValue Is Boolean Then
+                Return If(CBool(formattedValue), Column.TrueValue, Column.FalseValue)
+            End If
+            Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End Function
     End Class
 
     ''' <summary>

@@ -22,9 +22,9 @@ Public Class SysMsgTests
         Return CType(f.Controls.Find(name, True)(0), DataGridView)
     End Function
 
-    ''' <summary>Clicks a cell as the user does (the grid raises CellClick).</summary>
-    Private Shared Sub ClickCell(ByVal g As DataGridView, ByVal column As String, ByVal row As Integer)
-        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.Columns(column).Index, row)})
+    ''' <summary>Clicks a cell (CellClick) or its content (CellContentClick) as the user does.</summary>
+    Private Shared Sub ClickCell(ByVal g As DataGridView, ByVal column As String, ByVal row As Integer, Optional ByVal handler As String = "OnCellClick")
+        GetType(DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.Columns(column).Index, row)})
     End Sub
 
     Private Shared Sub Click(ByVal f As Form, ByVal button As String)
@@ -68,7 +68,7 @@ Public Class SysMsgTests
                       ' the old message: new subject, ticked as deleted
                       dt.Rows(0)("SUBJECT") = "Alt geändert"
                       g.CurrentCell = g.Rows(0).Cells("colDeleted")
-                      g.Rows(0).Cells("colDeleted").Value = CType(g.Columns("colDeleted"), DataGridViewCheckBoxColumn).TrueValue
+                      ClickCell(g, "colDeleted", 0, "OnCellContentClick")
                       g.EndEdit()
                       ' a new message for user 2, chosen in the user dialog
                       Dim r As DataRow = dt.NewRow
