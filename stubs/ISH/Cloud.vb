@@ -63,11 +63,17 @@ Namespace CloudServices
 
         Public Sub New()
             Text = "Cloud Login"
-            Height = 200
+            Height = 260
             Dim ok As New Button With {.Text = "OK", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
-            Controls.AddRange(New Control() {ok, m_Pwd, m_User, m_Url})
+            Dim cancel As New Button With {.Text = "Abbrechen", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.Cancel}
+            Controls.AddRange(New Control() {ok, cancel, m_Pwd, Caption("Passwort"), m_User, Caption("Benutzer"), m_Url, Caption("URL")})
             AcceptButton = ok
+            CancelButton = cancel
         End Sub
+
+        Private Shared Function Caption(ByVal text As String) As Label
+            Return New Label With {.Text = text, .Dock = DockStyle.Top, .AutoSize = False, .Height = 18}
+        End Function
 
         Public Property CloudUrl As String
             Get

@@ -226,6 +226,7 @@ Namespace ISH.PropertyGridEx
         Public Property DrawFlatToolbar As Boolean
         Public Shadows Property HelpBorderColor As Color
         Public Shadows Property ViewBorderColor As Color
+        Public Shadows Property DisabledItemForeColor As Color
         ''' <summary>The grid's own tool strip: sort buttons and separators, as the WinForms grid shows them.</summary>
         Public ReadOnly Property ToolStrip As New ToolStrip
         Public Property ShowCustomProperties As Boolean
