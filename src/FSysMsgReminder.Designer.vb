@@ -97,7 +97,7 @@ Partial Class FSysMsgReminder
         Me.colStartDate.DataPropertyName = "START_DATE"
         Me.colStartDate.HeaderText = "Gültig ab"
         Me.colStartDate.Name = "colStartDate"
-        Me.colStartDate.Width = 110
+        Me.colStartDate.Width = 130
         '
         'FSysMsgReminder
         '
