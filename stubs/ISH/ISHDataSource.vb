@@ -41,23 +41,13 @@ Namespace ISH.XMLStructure
         ''' gives an empty table. Nothing on an error.
         ''' </summary>
         Public Function RunQuery(ByVal sql As String, Optional ByVal params() As DbParameter = Nothing) As DataTable
-            Try
-                Using conn As New NpgsqlConnection(m_ConnectionString)
-                    conn.Open()
-                    Using cmd As NpgsqlCommand = CreateCommand(conn, sql, params)
-                        Dim dt As New DataTable()
-                        Using adapter As New NpgsqlDataAdapter(cmd)
-                            adapter.Fill(dt)
-                        End Using
-                        Return dt
-                    End Using
-                End Using
-            Catch ex As Threading.ThreadAbortException
-                Throw
-            Catch ex As Exception
-                LogSqlError(sql, ex)
-                Return Nothing
-            End Try
+            Return CType(Execute(sql, params, Function(cmd)
+                                                  Dim dt As New DataTable()
+                                                  Using adapter As New NpgsqlDataAdapter(cmd)
+                                                      adapter.Fill(dt)
+                                                  End Using
+                                                  Return dt
+                                              End Function), DataTable)
         End Function
 
         ''' <summary>
@@ -65,30 +55,26 @@ Namespace ISH.XMLStructure
         ''' DBNull.Value when that value is NULL.
         ''' </summary>
         Public Function GetValue(ByVal sql As String) As Object
-            Try
-                Using conn As New NpgsqlConnection(m_ConnectionString)
-                    conn.Open()
-                    Using cmd As NpgsqlCommand = CreateCommand(conn, sql, Nothing)
-                        Return cmd.ExecuteScalar()
-                    End Using
-                End Using
-            Catch ex As Threading.ThreadAbortException
-                Throw
-            Catch ex As Exception
-                LogSqlError(sql, ex)
-                Return Nothing
-            End Try
+            Return Execute(sql, Nothing, Function(cmd) cmd.ExecuteScalar())
         End Function
 
         ''' <summary>
-        ''' Runs a statement and returns the number of rows it changed; Nothing (0) on an error.
+        ''' Runs a statement and returns the number of rows it changed; 0 on an error.
         ''' </summary>
         Public Function ExcecuteNonQuery(ByVal sql As String, ByVal params() As DbParameter) As Integer
+            Return CInt(If(Execute(sql, params, Function(cmd) cmd.ExecuteNonQuery()), 0))
+        End Function
+
+        ''' <summary>
+        ''' Runs the statement on a connection of its own through run; on an SQL error it logs and
+        ''' gives Nothing.
+        ''' </summary>
+        Private Function Execute(ByVal sql As String, ByVal params() As DbParameter, ByVal run As Func(Of NpgsqlCommand, Object)) As Object
             Try
                 Using conn As New NpgsqlConnection(m_ConnectionString)
                     conn.Open()
                     Using cmd As NpgsqlCommand = CreateCommand(conn, sql, params)
-                        Return cmd.ExecuteNonQuery()
+                        Return run(cmd)
                     End Using
                 End Using
             Catch ex As Threading.ThreadAbortException
@@ -97,10 +83,6 @@ Namespace ISH.XMLStructure
                 LogSqlError(sql, ex)
                 Return Nothing
             End Try
-        End Function
-
-        Public Function ExcecuteNonQuery(ByVal sql As String) As Integer
-            Return ExcecuteNonQuery(sql, Nothing)
         End Function
 
         ''' <summary>
