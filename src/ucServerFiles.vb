@@ -1023,7 +1023,7 @@ Public Class ucServerFiles
                 ' passes Nothing on to the appointment.
                 Dim datum_Erinnerung As Date?
                 If IsDate(row("Datum_erinnerung")) Then
-                    datum_Erinnerung = row("Datum_erinnerung")
+                    datum_Erinnerung = CDate(row("Datum_erinnerung"))
                 End If
 
                 ' Appointments are found by document ID within "Allgemeine Dokumente"/"Dokumente".

@@ -173,6 +173,7 @@ Namespace ISH.PropertyGridEx
         Public Property DrawFlatToolbar As Boolean
         Public Shadows Property HelpBorderColor As Color
         Public Shadows Property ViewBorderColor As Color
+        Public Shadows Property DisabledItemForeColor As Color
         ''' <summary>The grid's own tool strip: sort buttons and separators, as the WinForms grid shows them.</summary>
         Public ReadOnly Property ToolStrip As New ToolStrip
         Public Property ShowCustomProperties As Boolean
@@ -213,6 +214,16 @@ Namespace ISH.PropertyGridEx
                 End Get
             End Property
         End Class
+
+        ''' <summary>
+        ''' Reports the value a CustomProperty had before the edit as OldValue, as the .NET grid
+        ''' does (Mono's grid reports the new value there).
+        ''' </summary>
+        Protected Overrides Sub OnPropertyValueChanged(e As PropertyValueChangedEventArgs)
+            Dim d As CustomProperty.CustomPropertyDescriptor = If(e.ChangedItem Is Nothing, Nothing, TryCast(e.ChangedItem.PropertyDescriptor, CustomProperty.CustomPropertyDescriptor))
+            If d IsNot Nothing Then e = New PropertyValueChangedEventArgs(e.ChangedItem, d.PreviousValue)
+            MyBase.OnPropertyValueChanged(e)
+        End Sub
 
         Public Overrides Sub Refresh()
             If ShowCustomProperties Then
@@ -405,7 +416,11 @@ Namespace ISH.PropertyGridEx
             End Function
             Public Overrides Sub ResetValue(component As Object)
             End Sub
+            ''' <summary>The value shown before the last SetValue.</summary>
+            Public Property PreviousValue As Object
+
             Public Overrides Sub SetValue(component As Object, value As Object)
+                PreviousValue = GetValue(component)
                 CustomProperty.Value = value
             End Sub
             Public Overrides Function ShouldSerializeValue(component As Object) As Boolean
