@@ -832,7 +832,7 @@ Public Class ucServerFiles
         Try
             If lstItems.SelectedItems.Count <> 1 Then Exit Sub
             Dim row As DataRow = CType(lstItems.SelectedItems.Item(0).Tag, DataRow)
-            If MsgBox("Soll die Verknüpfung """ & row("Name").ToString & """ gelöscht werden?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Verknüpfung löschen...") <> MsgBoxResult.Yes Then Exit Sub
+            If MsgBox("Soll die Verknüpfung """ & row("Label").ToString & """ gelöscht werden?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Verknüpfung löschen...") <> MsgBoxResult.Yes Then Exit Sub
 
             m_ds.ExcecuteNonQuery("DELETE FROM T_DOC_EXT WHERE DocID=@id", {m_ds.GetNewParameter("id", row("ID"))})
             m_ds.ExcecuteNonQuery("DELETE FROM ixDoc WHERE ID=@id", {m_ds.GetNewParameter("id", row("ID"))})

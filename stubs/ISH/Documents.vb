@@ -1,7 +1,8 @@
 ' Stand-in for the host framework's document services (ISH.BLL.Documents, DocServerLib and the
 ' appointment layer), which are not to be had. Documents are files copied into the document
 ' folder named by the setting RKVView.Documents.DocumentFolder and recorded in ixDoc and
-' T_DOC_EXT; image data may sit in t_doc_bin; appointments live in rkvview.t_termine.
+' T_DOC_EXT; image data may sit in t_doc_bin; appointments live in rkvview.t_termine. Documents
+' open with the program the setting RKVView.Documents.OpenWith names, else with the system's.
 Imports System.Data.Common
 Imports ISH.XMLStructure
 
@@ -80,10 +81,19 @@ Namespace ISH.BLL.Documents
             End Using
         End Function
 
-        ''' <summary>Opens the document's file with the program registered for it.</summary>
+        ''' <summary>
+        ''' Opens the document's file with the program the setting RKVView.Documents.OpenWith
+        ''' names, or else with the program registered for it.
+        ''' </summary>
         Public Shared Sub OpenDocument(ByVal docId As Integer, ByVal ds As ISHDataSource)
             Dim doc As Document = LoadDocumentThumbnail(docId, ds)
-            If doc IsNot Nothing Then Process.Start(New ProcessStartInfo(doc.DestFile) With {.UseShellExecute = True})
+            If doc Is Nothing Then Return
+            Dim program As String = PropertyService.Get("RKVView.Documents.OpenWith", "")
+            If program = "" Then
+                Process.Start(New ProcessStartInfo(doc.DestFile) With {.UseShellExecute = True})
+            Else
+                Process.Start(New ProcessStartInfo(program, """" & doc.DestFile & """") With {.UseShellExecute = False})
+            End If
         End Sub
     End Class
 

@@ -21,6 +21,8 @@ Namespace RKVView
         <STAThread>
         Public Sub Main(ByVal args As String())
             If args.Length > 0 Then PropertyService.Load(args(0))
+            ' The program runs in the culture of its language setting (dates as dd.MM.yyyy).
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(PropertyService.Get("RKVView.Core.Language", "de-AT"))
             Application.EnableVisualStyles()
             AddHandler LogHandler.ErrorShown, Sub(t, msg, ex) MessageBox.Show(msg & If(ex Is Nothing, "", vbNewLine & ex.Message), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Dim host As New MainForm

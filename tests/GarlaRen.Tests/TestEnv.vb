@@ -10,7 +10,7 @@ Public Module TestEnv
     ''' <summary>The test database: GARLAREN_DB names it, as for stubs/db/setup.sh.</summary>
     Public ReadOnly Property ConnectionString As String = "Host=127.0.0.1;Port=5432;Username=garlaren;Password=garlaren;Database=" & If(Environment.GetEnvironmentVariable("GARLAREN_DB"), "garlaren")
 
-    Public ReadOnly Property Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "garlaren-tests")
+    Public ReadOnly Property Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "garlaren-tests-" & If(Environment.GetEnvironmentVariable("GARLAREN_DB"), "garlaren"))
 
     ''' <summary>
     ''' A fresh start: empty tables, the demo user (ixUser 1) with the given rights
