@@ -14,6 +14,10 @@ work="${TMPDIR:-/tmp}/rkvview-demo"
 mkdir -p "$work"
 sed "s#DEMO_DIR#$work#g" "$here/stubs/RKVView/demo.settings" > "$work/demo.settings"
 cp "$here/stubs/RKVView/demo.rkvv" "$work/demo.rkvv"
+# the demo documents the demo links name (their paths are relative to the work folder)
+mkdir -p "$work/documents"
+cp "$here/stubs/RKVView/documents/"* "$work/documents/"
+cd "$work"
 exe="$here/stubs/RKVView/bin/Release/net48/RKVView.exe"
 if [ -n "${DISPLAY:-}" ]; then
     exec mono "$exe" "$work/demo.settings" "$work/demo.rkvv"

@@ -47,7 +47,7 @@ Namespace ISH.BLL.Documents
             Dim folder As String = PropertyService.Get("RKVView.Documents.DocumentFolder", IO.Path.Combine(IO.Path.GetTempPath(), "RKVView", "Documents"))
             IO.Directory.CreateDirectory(folder)
             doc.DestFile = IO.Path.Combine(folder, IO.Path.GetFileName(doc.SourceFile))
-            IO.File.Copy(doc.SourceFile, doc.DestFile, True)
+            If IO.Path.GetFullPath(doc.SourceFile) <> IO.Path.GetFullPath(doc.DestFile) Then IO.File.Copy(doc.SourceFile, doc.DestFile, True)
             Dim cat As Object = ds.GetValue("SELECT Category FROM T_DOC_CAT WHERE CategoryId=" & doc.CategoryId)
             Dim word As Object = ds.GetValue("SELECT Word FROM T_DOC_WORDTOCAT WHERE CategoryId=" & doc.CategoryId & " AND WID=" & doc.WordId)
             ds.ExcecuteNonQuery("INSERT INTO ixDoc (ObjId,RKV,RKVID,Name,Label,ToolTip,Path,Ext,Type,Words,Categories,UId,ContextId) VALUES (126,@rkv,@rkvid,@name,@label,@tooltip,@path,@ext,'A',@words,@categories,@uid,0)",

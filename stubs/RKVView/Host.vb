@@ -101,12 +101,14 @@ Namespace RKVView
             left.TabPages(0).Controls.Add(ElementList)
             left.TabPages.Add(New TabPage("Suche"))
             left.TabPages(1).Controls.Add(SearchPanel)
-            Dim right As New SplitContainer With {.Dock = DockStyle.Fill, .Orientation = Orientation.Horizontal}
+            Dim right As New TabControl With {.Dock = DockStyle.Fill}
             Dim propHost As New Panel With {.Dock = DockStyle.Fill}
             propHost.Controls.Add(PropertyPanel)
             propHost.Controls.Add(PropertyToolStrip)
-            right.Panel1.Controls.Add(propHost)
-            right.Panel2.Controls.Add(FileLinkContainer)
+            right.TabPages.Add(New TabPage("Eigenschaften"))
+            right.TabPages(0).Controls.Add(propHost)
+            right.TabPages.Add(New TabPage("Dateiverknüpfungen"))
+            right.TabPages(1).Controls.Add(FileLinkContainer)
             Dim middle As New SplitContainer With {.Dock = DockStyle.Fill}
             middle.Panel1.Controls.Add(PanelTabs)
             middle.Panel2.Controls.Add(right)
@@ -127,7 +129,13 @@ Namespace RKVView
         ''' <summary>Creates the plug-in classes of GarlaRen.dll, hands them the manager and announces the extension points.</summary>
         Private Sub LoadPlugIns()
             Dim asm As Assembly = Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GarlaRen.dll"))
-            For Each t As Type In asm.GetExportedTypes
+            Dim types As Type()
+            Try
+                types = asm.GetExportedTypes
+            Catch ex As ReflectionTypeLoadException
+                types = ex.Types.Where(Function(x) x IsNot Nothing AndAlso x.IsPublic).ToArray
+            End Try
+            For Each t As Type In types
                 If t.GetCustomAttributes(GetType(PlugInInfoAttribute), False).Length = 0 OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
                 If Not GetType(IPlugIn).IsAssignableFrom(t) Then Continue For
                 Dim p As IPlugIn = CType(Activator.CreateInstance(t), IPlugIn)

@@ -165,13 +165,22 @@ INSERT INTO t_doc_wordtocat (categoryid, wid, word) VALUES
     (2, 3, 'Grundriss'),
     (1950, 10, 'Dateiverknuepfung');
 
+-- Links as the server files panel keys them: a room by its RKV id and GewerkID, the plan by its
+-- file name. Paths are relative to the folder the start command runs in (its demo documents).
 INSERT INTO ixdoc (id, objid, rkv, rkvid, name, label, tooltip, path, ext, type, words, categories, uid, contextid) VALUES
-    (1, 126, 'RKV', '000117-001-001-001-001', 'Mietvertrag_E01', 'Mietvertrag Büro E.01', 'Mietvertrag des Büros', 'docs', 'txt', 'A', 'Mietvertrag', 'Verträge', 1, 0),
-    (2, 126, 'RKV', '000117-001-002-001-001', 'Grundriss_101', 'Grundriss 1.01', 'Grundriss Leitung', 'docs', 'txt', 'A', 'Grundriss', 'Pläne', 1, 0);
+    (1, 126, 'RKV', '000117-001-001-001-001_49', 'Mietvertrag_E01', 'Mietvertrag Büro E.01', 'Mietvertrag des Büros', 'documents', 'txt', 'A', 'Mietvertrag', 'Verträge', 1, 0),
+    (2, 126, 'RKV', '000117-001-002-001-001_49', 'Grundriss_101', 'Grundriss 1.01', 'Grundriss Leitung', 'documents', 'png', 'A', 'Grundriss', 'Pläne', 1, 0),
+    (3, 126, 'RKV', 'demo', 'Planbeschreibung', 'Planbeschreibung', 'Beschreibung der Pläne', 'documents', 'txt', 'A', '', 'Pläne', 1, 0),
+    (4, 126, 'RKV', '000117-001-001-001-002_49', 'Ausstattung_E02', 'Ausstattung E.02', 'Foto und Ausstattung', 'documents', 'txt', 'A', 'Dateiverknuepfung', 'DocDateiverknuepfung', 2, 0);
 
 INSERT INTO t_doc_ext (categoryid, wid, rkv_id, docid, bezeichnung, az, datum_vertrag, datum_beginn, datum_ende, datum_erinnerung) VALUES
-    (1, 1, '000117-001-001-001-001', 1, 'Mietvertrag für das Büro E.01', 'MV-2021/07', '01.02.2021', '01.03.2021', '28.02.2026', ''),
-    (2, 3, '000117-001-002-001-001', 2, 'Grundriss Stand 2021', '', '', '', '', '');
+    (1, 1, '000117-001-001-001-001_49', 1, 'Mietvertrag für das Büro E.01', 'MV-2021/07', '01.02.2021', '01.03.2021', '28.02.2026', ''),
+    (2, 3, '000117-001-002-001-001_49', 2, 'Grundriss Stand 2021', '', '', '', '', ''),
+    (1950, 10, '000117-001-001-001-002_49', 4, 'Besprechungsraum klein', '', '', '', '', '');
+
+-- A photo kept in the database (the preview shows it).
+INSERT INTO t_doc_bin (docid, documentdata) VALUES
+    (4, decode('89504e470d0a1a0a0000000d49484452000000780000005008020000005df926de0000008a4944415478daedd04111000004003089c511471c39b4701ebb5b8245f570201488168d68d1a22d88168d68d1a22d88168d68d1a2112d1ad1a245235a34a2458b46b468448b168d68d188162d1ad1a2112d5a34a245235ab468448b46f4bbe8aee48068d1a2112d5ab402d1a2112d5ab405d1a2112d5ab405d1a2112d5a34a245235ab468448b46f44b0b5fe2ebf551cd1e640000000049454e44ae426082', 'hex'));
 
 -- System messages, users, groups, reports --------------------------------------------------
 
