@@ -80,10 +80,6 @@ Public Class ServerFilesTests
         item.GetType().GetMethod("SetValue", {GetType(Object), GetType(String).MakeByRefType}).Invoke(item, {value, Nothing})
     End Sub
 
-    Private Shared Function BoxText(ByVal f As Form) As String
-        Return CStr(f.GetType().GetField("msgbox_text", Any).GetValue(f))
-    End Function
-
     ''' <summary>Runs the action, answering each message box it shows; returns the last box's text (Nothing without one).</summary>
     Private Shared Function Answer(ByVal result As DialogResult, ByVal action As Action, Optional ByVal dialog As Action(Of Form) = Nothing) As String
         Dim text As String = Nothing
@@ -93,7 +89,7 @@ Public Class ServerFilesTests
                                For Each f As Form In Application.OpenForms.Cast(Of Form).Except(handled).ToArray
                                    If f.GetType().Name = "MessageBoxForm" Then
                                        handled.Add(f)
-                                       text = BoxText(f)
+                                       text = CStr(f.GetType().GetField("msgbox_text", Any).GetValue(f))
                                        f.DialogResult = result
                                    ElseIf dialog IsNot Nothing AndAlso f.Modal Then
                                        handled.Add(f)
