@@ -279,6 +279,16 @@ Namespace ISH.PropertyGridEx
             End Property
         End Class
 
+        ''' <summary>
+        ''' Reports the value a CustomProperty had before the edit as OldValue, as the .NET grid
+        ''' does (Mono's grid reports the new value there).
+        ''' </summary>
+        Protected Overrides Sub OnPropertyValueChanged(e As PropertyValueChangedEventArgs)
+            Dim d As CustomProperty.CustomPropertyDescriptor = If(e.ChangedItem Is Nothing, Nothing, TryCast(e.ChangedItem.PropertyDescriptor, CustomProperty.CustomPropertyDescriptor))
+            If d IsNot Nothing Then e = New PropertyValueChangedEventArgs(e.ChangedItem, d.PreviousValue)
+            MyBase.OnPropertyValueChanged(e)
+        End Sub
+
         Public Overrides Sub Refresh()
             If ShowCustomProperties Then
                 Dim items As CustomPropertyCollection = If(ShowCustomPropertiesSet AndAlso ItemSet.Count > 0, ItemSet(0), Item)
@@ -470,7 +480,11 @@ Namespace ISH.PropertyGridEx
             End Function
             Public Overrides Sub ResetValue(component As Object)
             End Sub
+            ''' <summary>The value shown before the last SetValue.</summary>
+            Public Property PreviousValue As Object
+
             Public Overrides Sub SetValue(component As Object, value As Object)
+                PreviousValue = GetValue(component)
                 CustomProperty.Value = value
             End Sub
             Public Overrides Function ShouldSerializeValue(component As Object) As Boolean

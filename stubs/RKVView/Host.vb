@@ -21,6 +21,8 @@ Namespace RKVView
         <STAThread>
         Public Sub Main(ByVal args As String())
             If args.Length > 0 Then PropertyService.Load(args(0))
+            ' The program runs in the culture of its language setting (dates as dd.MM.yyyy).
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(PropertyService.Get("RKVView.Core.Language", "de-AT"))
             Application.EnableVisualStyles()
             AddHandler LogHandler.ErrorShown, Sub(t, msg, ex) MessageBox.Show(msg & If(ex Is Nothing, "", vbNewLine & ex.Message), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' An error a click leaves unhandled is shown, and the host keeps running.
@@ -101,12 +103,14 @@ Namespace RKVView
             left.TabPages(0).Controls.Add(ElementList)
             left.TabPages.Add(New TabPage("Suche"))
             left.TabPages(1).Controls.Add(SearchPanel)
-            Dim right As New SplitContainer With {.Dock = DockStyle.Fill, .Orientation = Orientation.Horizontal}
+            Dim right As New TabControl With {.Dock = DockStyle.Fill}
             Dim propHost As New Panel With {.Dock = DockStyle.Fill}
             propHost.Controls.Add(PropertyPanel)
             propHost.Controls.Add(PropertyToolStrip)
-            right.Panel1.Controls.Add(propHost)
-            right.Panel2.Controls.Add(FileLinkContainer)
+            right.TabPages.Add(New TabPage("Eigenschaften"))
+            right.TabPages(0).Controls.Add(propHost)
+            right.TabPages.Add(New TabPage("Dateiverknüpfungen"))
+            right.TabPages(1).Controls.Add(FileLinkContainer)
             Dim middle As New SplitContainer With {.Dock = DockStyle.Fill}
             middle.Panel1.Controls.Add(PanelTabs)
             middle.Panel2.Controls.Add(right)
