@@ -328,45 +328,18 @@ Namespace ISH.PropertyGridEx
 
         ''' <summary>Shows the visible items of a collection in a PropertyGrid.</summary>
         Public Class Descriptor
-            Implements ICustomTypeDescriptor
+            Inherits CustomTypeDescriptor
             Private ReadOnly m_Items As CustomPropertyCollection
             Public Sub New(ByVal items As CustomPropertyCollection)
                 m_Items = items
             End Sub
-            Public Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+            Public Overrides Function GetProperties() As PropertyDescriptorCollection
                 Return New PropertyDescriptorCollection((From p In m_Items Where p.Visible Select New CustomProperty.CustomPropertyDescriptor(p)).ToArray)
             End Function
-            Public Function GetProperties(attributes() As Attribute) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+            Public Overrides Function GetProperties(attributes() As Attribute) As PropertyDescriptorCollection
                 Return GetProperties()
             End Function
-            Public Function GetAttributes() As AttributeCollection Implements ICustomTypeDescriptor.GetAttributes
-                Return AttributeCollection.Empty
-            End Function
-            Public Function GetClassName() As String Implements ICustomTypeDescriptor.GetClassName
-                Return Nothing
-            End Function
-            Public Function GetComponentName() As String Implements ICustomTypeDescriptor.GetComponentName
-                Return Nothing
-            End Function
-            Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
-                Return New TypeConverter
-            End Function
-            Public Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
-                Return Nothing
-            End Function
-            Public Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
-                Return Nothing
-            End Function
-            Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
-                Return Nothing
-            End Function
-            Public Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-                Return EventDescriptorCollection.Empty
-            End Function
-            Public Function GetEvents(attributes() As Attribute) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-                Return EventDescriptorCollection.Empty
-            End Function
-            Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
+            Public Overrides Function GetPropertyOwner(pd As PropertyDescriptor) As Object
                 Return Me
             End Function
         End Class

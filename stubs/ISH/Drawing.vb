@@ -36,7 +36,7 @@ Namespace ISH.XMLStructure
     ''' editor and converter.
     ''' </summary>
     Public Class ISHTypeDescriptor
-        Implements ICustomTypeDescriptor
+        Inherits CustomTypeDescriptor
 
         Private ReadOnly m_Properties As New List(Of cISHProperty)
         Private ReadOnly m_Values As New Dictionary(Of String, Object)
@@ -77,42 +77,15 @@ Namespace ISH.XMLStructure
             Return m_Properties.FirstOrDefault(Function(p) p.Name = name)
         End Function
 
-        Public Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+        Public Overrides Function GetProperties() As PropertyDescriptorCollection
             Return New PropertyDescriptorCollection(m_Properties.ToArray)
         End Function
 
-        Public Function GetProperties(attributes() As Attribute) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+        Public Overrides Function GetProperties(attributes() As Attribute) As PropertyDescriptorCollection
             Return GetProperties()
         End Function
 
-        Public Function GetAttributes() As AttributeCollection Implements ICustomTypeDescriptor.GetAttributes
-            Return AttributeCollection.Empty
-        End Function
-        Public Function GetClassName() As String Implements ICustomTypeDescriptor.GetClassName
-            Return Nothing
-        End Function
-        Public Function GetComponentName() As String Implements ICustomTypeDescriptor.GetComponentName
-            Return Nothing
-        End Function
-        Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
-            Return New TypeConverter
-        End Function
-        Public Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
-            Return Nothing
-        End Function
-        Public Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
-            Return Nothing
-        End Function
-        Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
-            Return Nothing
-        End Function
-        Public Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-            Return EventDescriptorCollection.Empty
-        End Function
-        Public Function GetEvents(attributes() As Attribute) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-            Return EventDescriptorCollection.Empty
-        End Function
-        Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
+        Public Overrides Function GetPropertyOwner(pd As PropertyDescriptor) As Object
             Return Me
         End Function
 
