@@ -15,6 +15,10 @@ mkdir -p "$work"
 sed "s#DEMO_DIR#$work#g" "$here/stubs/RKVView/demo.settings" > "$work/demo.settings"
 cp "$here/stubs/RKVView/demo.rkvv" "$work/demo.rkvv"
 cp "$here/stubs/RKVView/demo.ifc" "$work/demo.ifc"
+# the demo documents the demo links name (their paths are relative to the work folder)
+mkdir -p "$work/documents"
+cp "$here/stubs/RKVView/documents/"* "$work/documents/"
+cd "$work"
 # reports folder: the demo reports, and the template folders of the report designer
 mkdir -p "$work/Reports/Word" "$work/Reports/Excel"
 cp "$here"/stubs/RKVView/Reports/*.sql "$work/Reports/"

@@ -7,6 +7,30 @@ Namespace ISH
 
     Public Class ISH_DataGridView
         Inherits DataGridView
+
+        ''' <summary>
+        ''' A row begun in the new-row line becomes a new row of the bound list, and the current
+        ''' cell moves into it (Mono's grid swaps the line for the list's row while its current
+        ''' cell still sits in the line, and loses its place).
+        ''' </summary>
+        Protected Overrides Sub OnUserAddedRow(ByVal e As DataGridViewRowEventArgs)
+            Dim cm As CurrencyManager = If(DataSource Is Nothing, Nothing, TryCast(BindingContext(DataSource, DataMember), CurrencyManager))
+            Dim column As Integer = CurrentCellAddress.X
+            If cm Is Nothing OrElse column < 0 Then
+                MyBase.OnUserAddedRow(e)
+                Return
+            End If
+            CurrentCell = Nothing
+            cm.AddNew()
+            CurrentCell = Rows(cm.Position).Cells(column)
+        End Sub
+
+        ''' <summary>Leaving the grid (for a button or a dialog) commits the row being edited to the bound list.</summary>
+        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+            MyBase.OnLeave(e)
+            Dim cm As CurrencyManager = If(DataSource Is Nothing, Nothing, TryCast(BindingContext(DataSource, DataMember), CurrencyManager))
+            If cm IsNot Nothing AndAlso EndEdit() Then cm.EndCurrentEdit()
+        End Sub
     End Class
 
     Public Class ISH_ListView
@@ -26,12 +50,41 @@ Namespace ISH
         End Sub
     End Class
 
-    ''' <summary>A check-box column whose cells keep their value type (no three-state).</summary>
+    ''' <summary>
+    ''' A check-box column whose cells keep their value type (no three-state): a tick writes
+    ''' TrueValue, an untick FalseValue, and a value equal to TrueValue shows as ticked.
+    ''' </summary>
     Public Class DataGridViewFixedCheckBoxColumn
         Inherits DataGridViewCheckBoxColumn
         Public Sub New()
+            CellTemplate = New DataGridViewFixedCheckBoxCell
             ThreeState = False
         End Sub
+    End Class
+
+    Public Class DataGridViewFixedCheckBoxCell
+        Inherits DataGridViewCheckBoxCell
+
+        Private ReadOnly Property Column As DataGridViewCheckBoxColumn
+            Get
+                Return TryCast(OwningColumn, DataGridViewCheckBoxColumn)
+            End Get
+        End Property
+
+        ''' <summary>The value held, as the tick it stands for (Mono's cell draws only True and False).</summary>
+        Protected Overrides Function GetValue(ByVal rowIndex As Integer) As Object
+            Dim v As Object = MyBase.GetValue(rowIndex)
+            If Column Is Nothing OrElse Column.TrueValue Is Nothing OrElse v Is Nothing OrElse IsDBNull(v) OrElse TypeOf v Is Boolean Then Return v
+            Return Convert.ToString(v) = Convert.ToString(Convert.ChangeType(Column.TrueValue, v.GetType))
+        End Function
+
+        ''' <summary>A tick as the value it writes: TrueValue or FalseValue.</summary>
+        Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
+            If Column IsNot Nothing AndAlso Column.TrueValue IsNot Nothing AndAlso TypeOf formattedValue Is Boolean Then
+                Return If(CBool(formattedValue), Column.TrueValue, Column.FalseValue)
+            End If
+            Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End Function
     End Class
 
     ''' <summary>
@@ -104,7 +157,7 @@ Namespace ISH
         End Sub
     End Class
 
-    ''' <summary>The host's property panel grid: a PropertyGridEx with the grid's value-changed event and refresh hook.</summary>
+    ''' <summary>The host's property panel grid: a PropertyGridEx with the grid's value-changed event, refresh hook and the properties' value UI items.</summary>
     Public Class ISHPropertyGrid
         Inherits UserControl
 
@@ -135,6 +188,26 @@ Namespace ISH
             AddHandler PropertyGrid.PropertyValueChanged, Sub(s, e)
                                                              RaiseEvent PropertyValueChanged(Me, New ISHPropertyValueChangedEventArgs(e.ChangedItem.PropertyDescriptor.Name, e.ChangedItem.Value, e.OldValue))
                                                          End Sub
+            ' The selected property's value UI items (which the Mono grid does not draw) are offered in its context menu.
+            Dim menu As New ContextMenuStrip
+            AddHandler menu.Opening, Sub(s, e)
+                                         menu.Items.Clear()
+                                         Dim pd = TryCast(PropertyGrid.SelectedGridItem?.PropertyDescriptor, ISH.XMLStructure.ISHTypeDescriptor.cISHProperty)
+                                         If pd IsNot Nothing Then
+                                             For Each item As PropertyValueUIItem In pd.PropertyValueUIItems
+                                                 menu.Items.Add(item.ToolTip, item.Image, Sub() item.InvokeHandler.Invoke(Nothing, pd, item))
+                                             Next
+                                         End If
+                                         e.Cancel = menu.Items.Count = 0
+                                     End Sub
+            SetMenu(PropertyGrid, menu)
+        End Sub
+
+        Private Shared Sub SetMenu(ByVal c As Control, ByVal menu As ContextMenuStrip)
+            c.ContextMenuStrip = menu
+            For Each child As Control In c.Controls
+                SetMenu(child, menu)
+            Next
         End Sub
 
         Public Property SelectedObject As Object
@@ -145,15 +218,6 @@ Namespace ISH
                 PropertyGrid.SelectedObject = value
             End Set
         End Property
-
-        ''' <summary>Sets a property's value through the grid, as an edit by the user does.</summary>
-        Public Sub EditValue(ByVal propertyName As String, ByVal value As Object)
-            Dim td As ICustomTypeDescriptor = TryCast(SelectedObject, ICustomTypeDescriptor)
-            Dim pd As PropertyDescriptor = If(td IsNot Nothing, td.GetProperties().Find(propertyName, False), TypeDescriptor.GetProperties(SelectedObject).Find(propertyName, False))
-            Dim old As Object = pd.GetValue(SelectedObject)
-            pd.SetValue(SelectedObject, value)
-            RaiseEvent PropertyValueChanged(Me, New ISHPropertyValueChangedEventArgs(propertyName, value, old))
-        End Sub
     End Class
 
 End Namespace
@@ -215,6 +279,16 @@ Namespace ISH.PropertyGridEx
             End Property
         End Class
 
+        ''' <summary>
+        ''' Reports the value a CustomProperty had before the edit as OldValue, as the .NET grid
+        ''' does (Mono's grid reports the new value there).
+        ''' </summary>
+        Protected Overrides Sub OnPropertyValueChanged(e As PropertyValueChangedEventArgs)
+            Dim d As CustomProperty.CustomPropertyDescriptor = If(e.ChangedItem Is Nothing, Nothing, TryCast(e.ChangedItem.PropertyDescriptor, CustomProperty.CustomPropertyDescriptor))
+            If d IsNot Nothing Then e = New PropertyValueChangedEventArgs(e.ChangedItem, d.PreviousValue)
+            MyBase.OnPropertyValueChanged(e)
+        End Sub
+
         Public Overrides Sub Refresh()
             If ShowCustomProperties Then
                 Dim items As CustomPropertyCollection = If(ShowCustomPropertiesSet AndAlso ItemSet.Count > 0, ItemSet(0), Item)
@@ -254,45 +328,18 @@ Namespace ISH.PropertyGridEx
 
         ''' <summary>Shows the visible items of a collection in a PropertyGrid.</summary>
         Public Class Descriptor
-            Implements ICustomTypeDescriptor
+            Inherits CustomTypeDescriptor
             Private ReadOnly m_Items As CustomPropertyCollection
             Public Sub New(ByVal items As CustomPropertyCollection)
                 m_Items = items
             End Sub
-            Public Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+            Public Overrides Function GetProperties() As PropertyDescriptorCollection
                 Return New PropertyDescriptorCollection((From p In m_Items Where p.Visible Select New CustomProperty.CustomPropertyDescriptor(p)).ToArray)
             End Function
-            Public Function GetProperties(attributes() As Attribute) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+            Public Overrides Function GetProperties(attributes() As Attribute) As PropertyDescriptorCollection
                 Return GetProperties()
             End Function
-            Public Function GetAttributes() As AttributeCollection Implements ICustomTypeDescriptor.GetAttributes
-                Return AttributeCollection.Empty
-            End Function
-            Public Function GetClassName() As String Implements ICustomTypeDescriptor.GetClassName
-                Return Nothing
-            End Function
-            Public Function GetComponentName() As String Implements ICustomTypeDescriptor.GetComponentName
-                Return Nothing
-            End Function
-            Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
-                Return New TypeConverter
-            End Function
-            Public Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
-                Return Nothing
-            End Function
-            Public Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
-                Return Nothing
-            End Function
-            Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
-                Return Nothing
-            End Function
-            Public Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-                Return EventDescriptorCollection.Empty
-            End Function
-            Public Function GetEvents(attributes() As Attribute) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-                Return EventDescriptorCollection.Empty
-            End Function
-            Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
+            Public Overrides Function GetPropertyOwner(pd As PropertyDescriptor) As Object
                 Return Me
             End Function
         End Class
@@ -406,7 +453,11 @@ Namespace ISH.PropertyGridEx
             End Function
             Public Overrides Sub ResetValue(component As Object)
             End Sub
+            ''' <summary>The value shown before the last SetValue.</summary>
+            Public Property PreviousValue As Object
+
             Public Overrides Sub SetValue(component As Object, value As Object)
+                PreviousValue = GetValue(component)
                 CustomProperty.Value = value
             End Sub
             Public Overrides Function ShouldSerializeValue(component As Object) As Boolean

@@ -22,9 +22,12 @@ Namespace RKVView
         Public Sub Main(ByVal args As String())
             If args.Length > 0 Then PropertyService.Load(args(0))
             PlugInManager.ReportsPath = PropertyService.Get("RKVView.Core.ReportsPath", PlugInManager.ReportsPath)
+            ' The program runs in the culture of its language setting (dates as dd.MM.yyyy).
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(PropertyService.Get("RKVView.Core.Language", "de-AT"))
             Application.EnableVisualStyles()
             AddHandler LogHandler.ErrorShown, Sub(t, msg, ex) MessageBox.Show(msg & If(ex Is Nothing, "", vbNewLine & ex.Message), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            AddHandler Application.ThreadException, Sub(o, e) LogHandler.ShowError(GetType(Program), "Unbehandelter Fehler.", e.Exception)
+            ' An error a click leaves unhandled is shown, and the host keeps running.
+            AddHandler Application.ThreadException, Sub(s, e) LogHandler.ShowError(GetType(Program), "Fehler", e.Exception)
             Dim host As New MainForm
             If args.Length > 1 Then host.OpenDrawing(args(1))
             Application.Run(host)
@@ -101,12 +104,14 @@ Namespace RKVView
             left.TabPages(0).Controls.Add(ElementList)
             left.TabPages.Add(New TabPage("Suche"))
             left.TabPages(1).Controls.Add(SearchPanel)
-            Dim right As New SplitContainer With {.Dock = DockStyle.Fill, .Orientation = Orientation.Horizontal}
+            Dim right As New TabControl With {.Dock = DockStyle.Fill}
             Dim propHost As New Panel With {.Dock = DockStyle.Fill}
             propHost.Controls.Add(PropertyPanel)
             propHost.Controls.Add(PropertyToolStrip)
-            right.Panel1.Controls.Add(propHost)
-            right.Panel2.Controls.Add(FileLinkContainer)
+            right.TabPages.Add(New TabPage("Eigenschaften"))
+            right.TabPages(0).Controls.Add(propHost)
+            right.TabPages.Add(New TabPage("Dateiverknüpfungen"))
+            right.TabPages(1).Controls.Add(FileLinkContainer)
             Dim middle As New SplitContainer With {.Dock = DockStyle.Fill}
             middle.Panel1.Controls.Add(PanelTabs)
             middle.Panel2.Controls.Add(right)
@@ -343,7 +348,7 @@ Namespace RKVView
         Private Sub ShowGoTo()
             GoTo_.Items.Clear()
             If m_Result Is Nothing OrElse Results.CurrentRow Is Nothing OrElse Results.CurrentRow.Index >= m_Result.Entries.Count Then Return
-            GoTo_.Items.AddRange(m_Result.Entries(Results.CurrentRow.Index).AttachedObjects)
+            GoTo_.Items.AddRange(m_Result.Entries(Results.CurrentRow.Index).AttachedObjects.Where(Function(a) a IsNot Nothing).ToArray)
             If GoTo_.Items.Count > 0 Then GoTo_.SelectedIndex = 0
         End Sub
     End Class
