@@ -12,6 +12,13 @@ from (
     from rkv.t_items_area ar
     where ar.gewerk_id = 49 and ar.end_date is null and rkv.GetAttValue(ar.attributes, 'NUTZUNG:') is not null
     union all
+    select 'Kosten', k.name || ' ' || cast(bk.prozent as varchar) || ' %', null, bk.rkv_id, 0
+    from t_fm_belegkosten bk join t_kosten k on k.id = bk.kosten_id
+    union all
+    select 'Mietareal', d.bezeichnung, null, left(d.rkv_id, 22), 0
+    from t_doc_ext d
+    where d.bezeichnung like 'Mietvertrag%'
+    union all
     select 'Elektro', 'Arbeitsplatz ' || right(p.rkv_id, 4), null, left(p.rkv_id, 22), 0
     from t_items_point p
     where p.gewerk_id = 196 and p.end_date is null
