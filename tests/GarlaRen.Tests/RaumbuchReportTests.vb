@@ -100,6 +100,8 @@ Public Class RaumbuchReportTests
                      "('A-1', 'NUTZUNG:Büro;ZUSATZINFORMATION_3:Empfang', 'a.dwg', '2021-03-15', '09:30:00', 'max', 49, NULL), " &
                      "('A-1', 'ZUSATZINFORMATION_3:alt', 'a.dwg', '2019-01-10', '08:00:00', 'max', 49, '2021-03-15'), " &
                      "('C-3', 'ZUSATZINFORMATION_3:Fläche', 'c.dwg', '2021-03-17', '10:00:00', 'max', 188, NULL)")
+        Click("mnuVELDALIXRaumliste") ' cancelled: nothing written
+        Assert.Empty(IO.Directory.GetFiles(TestEnv.Dir, "*.rkvdb"))
         m_Dialogs.FileName = IO.Path.Combine(TestEnv.Dir, "raeume.rkvdb")
         Click("mnuVELDALIXRaumliste")
         Dim bytes = IO.File.ReadAllBytes(m_Dialogs.FileName)
