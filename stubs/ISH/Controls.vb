@@ -39,6 +39,18 @@ Namespace ISH
 
     Public Class ISH_TreeView
         Inherits TreeView
+
+        ''' <summary>
+        ''' A right click on a node makes this tree the source control of the node's menu, as the
+        ''' WinForms tree does on .NET (Mono's tree leaves the menu's SourceControl empty).
+        ''' </summary>
+        Protected Overrides Sub OnNodeMouseClick(e As TreeNodeMouseClickEventArgs)
+            MyBase.OnNodeMouseClick(e)
+            Dim setSource = GetType(ContextMenuStrip).GetMethod("SetSourceControl", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If e.Button = MouseButtons.Right AndAlso e.Node.ContextMenuStrip IsNot Nothing AndAlso setSource IsNot Nothing Then
+                setSource.Invoke(e.Node.ContextMenuStrip, {Me})
+            End If
+        End Sub
     End Class
 
     ''' <summary>A grid column whose cells edit dates.</summary>

@@ -63,15 +63,14 @@ Public Class ReportDesignerTests
     End Sub
 
     ''' <summary>
-    ''' Right-clicks a template node and clicks the menu entry. Mono's tree shows the node's menu
-    ''' without its SourceControl, which .NET sets on the right click: set here as .NET does.
+    ''' Right-clicks a template node and clicks the menu entry.
     ''' </summary>
     Private Sub MenuClick(ByVal node As TreeNode, ByVal entry As String)
         Dim tree = C(Of TreeView)("tvTemplates")
         tree.SelectedNode = node
         Dim menu = node.ContextMenuStrip
-        menu.GetType.GetMethod("SetSourceControl", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(menu, {tree})
         menu.Show(tree, Point.Empty)
+        Raise(tree, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(node, MouseButtons.Right, 1, 0, 0))
         Raise(menu, "OnItemClicked", New ToolStripItemClickedEventArgs(menu.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = entry)))
     End Sub
 
