@@ -250,6 +250,11 @@ Namespace ISH.PropertyGridEx
         Public Shadows Property HelpBorderColor As Color
         Public Shadows Property ViewBorderColor As Color
         Public Shadows Property DisabledItemForeColor As Color
+        ''' <summary>
+        ''' Kept here and not handed to Mono's grid, which fills the category rows with this colour
+        ''' (it would paint them in the text colour).
+        ''' </summary>
+        Public Shadows Property CategoryForeColor As Color
         ''' <summary>The grid's own tool strip: sort buttons and separators, as the WinForms grid shows them.</summary>
         Public ReadOnly Property ToolStrip As New ToolStrip
         Public Property ShowCustomProperties As Boolean
