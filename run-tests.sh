@@ -9,14 +9,16 @@ dotnet build "$here/tests/GarlaRen.Tests/GarlaRen.Tests.vbproj" -c Release -nolo
 out="$here/tests/GarlaRen.Tests/bin/Release/net48"
 runner="$(ls -d "$HOME"/.nuget/packages/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe)"
 log="$(mktemp)"
+# the tests run with a home of their own, so that no saved state of Mono's dialogs (~/.mono) carries over
+testhome="$(mktemp -d)"
 set +e
-xvfb-run -a mono "$runner" "$out/GarlaRen.Tests.dll" -parallel none -noshadow "$@" 2>&1 | tee "$log"
+HOME="$testhome" timeout 1500 xvfb-run -a mono "$runner" "$out/GarlaRen.Tests.dll" -parallel none -noshadow "$@" 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
 set -e
 # the plain closing line: N passed, N failed
 total=$(grep -oE 'Total: [0-9]+' "$log" | tail -1 | grep -oE '[0-9]+' || echo 0)
 failed=$(grep -oE 'Failed: [0-9]+' "$log" | tail -1 | grep -oE '[0-9]+' || echo 0)
 skipped=$(grep -oE 'Skipped: [0-9]+' "$log" | tail -1 | grep -oE '[0-9]+' || echo 0)
-rm -f "$log"
+rm -rf "$log" "$testhome"
 echo "$((total - failed - skipped)) passed, $failed failed, $skipped skipped"
 exit $rc

@@ -6,7 +6,8 @@ Public Class ReportDialogs
     Implements IDisposable
 
     Private ReadOnly m_Timer As New Timer With {.Interval = 50}
-    Private ReadOnly m_Answered As New HashSet(Of Form)
+    ''' <summary>When each window was last answered.</summary>
+    Private ReadOnly m_Answered As New Dictionary(Of Form, Date)
     ''' <summary>The texts of the message boxes answered so far.</summary>
     Public ReadOnly Property Messages As New List(Of String)
     ''' <summary>The button a message box is answered with.</summary>
@@ -24,16 +25,18 @@ Public Class ReportDialogs
     End Function
 
     ''' <summary>
-    ''' Answers each modal window once. The click is posted, so that the tick ends first and the
+    ''' Answers each modal window, again when it is still open a second later (a click that came
+    ''' before the window was ready). The click is posted, so that the tick ends first and the
     ''' timer can answer a window the click opens (the overwrite question of a save dialog).
     ''' </summary>
     Private Sub Tick(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not m_Answered.Contains(x)).ToList
-            m_Answered.Add(f)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso (Not m_Answered.ContainsKey(x) OrElse Now - m_Answered(x) > TimeSpan.FromSeconds(1))).ToList
+            Dim first As Boolean = Not m_Answered.ContainsKey(f)
+            m_Answered(f) = Now
             Dim text As FieldInfo = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Dim button As Button
             If text IsNot Nothing Then
-                Messages.Add(CStr(text.GetValue(f)))
+                If first Then Messages.Add(CStr(text.GetValue(f)))
                 button = Buttons(f).First(Function(b) b.Text = Answer)
             ElseIf FileName Is Nothing Then
                 button = Buttons(f).First(Function(b) b.Text = "Cancel")
