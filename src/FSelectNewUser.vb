@@ -1,6 +1,4 @@
-Imports System.Data
 Imports ISH.XMLStructure
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Lets the user tick rows of a table (users, groups or DOX groups). The table's given columns

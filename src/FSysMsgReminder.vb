@@ -1,6 +1,4 @@
-Imports System.Data
 Imports ISH.XMLStructure
-Imports System.Windows.Forms
 Imports ISH.PlugInLib
 
 ''' <summary>
