@@ -208,7 +208,7 @@ Namespace ISH.XMLStructure.XMLDocument
             Return doc
         End Function
 
-        ''' <summary>Writes the elements with their current theme values back to the file.</summary>
+        ''' <summary>Writes the elements with their theme values (and no other values) back to the file.</summary>
         Public Sub Save()
             Dim root As New XElement("Drawing")
             For Each b As ISHGBase In GraphDoc.Elements
@@ -219,6 +219,8 @@ Namespace ISH.XMLStructure.XMLDocument
                 Dim node As ISHGraphNode = TryCast(b.AttachedObjects, ISHGraphNode)
                 If node IsNot Nothing Then
                     For Each pd As ISHTypeDescriptor.cISHProperty In node.ThemeFieldValues.GetProperties
+                        ' the values published for the element (the host shows them beside its theme values) stay out of the file
+                        If pd.Category <> ISHGraphNode.ThemeCategory Then Continue For
                         e.Add(New XElement("Value", New XAttribute("Name", pd.Name), Convert.ToString(node.ThemeFieldValues(pd.Name))))
                     Next
                 End If

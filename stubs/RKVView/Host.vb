@@ -200,9 +200,9 @@ Namespace RKVView
         End Sub
 
         ''' <summary>
-        ''' A new selection: the plug-ins are told, the list follows, and the property grid shows
-        ''' one element's theme values with the collected data published for its RKV id, or the
-        ''' selection.
+        ''' A new selection: each selected element's node gets the collected data published for its
+        ''' RKV id beside its theme values, the plug-ins are told, the list follows, and the
+        ''' property grid shows one element's values, or the selection.
         ''' </summary>
         Private Sub OnSelectionChanged()
             Dim sel As ISHHashArrayList = XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects
@@ -213,14 +213,16 @@ Namespace RKVView
             Next
             m_Selecting = False
             Dim shown As Object = Nothing
-            If sel.Count = 1 AndAlso TypeOf DirectCast(sel(0), ISHGBase).AttachedObjects Is ISHGraphNode Then
-                Dim b As ISHGBase = DirectCast(sel(0), ISHGBase)
+            For Each b As ISHGBase In sel
+                If Not TypeOf b.AttachedObjects Is ISHGraphNode Then Continue For
                 Dim td As ISHTypeDescriptor = WithCollectedData(b)
-                For Each p As IPlugIn In PlugIns
-                    p.UpgradeTypeDescriptorBeforSelect(td)
-                Next
-                shown = td
-            End If
+                If sel.Count = 1 Then
+                    For Each p As IPlugIn In PlugIns
+                        p.UpgradeTypeDescriptorBeforSelect(td)
+                    Next
+                    shown = td
+                End If
+            Next
             For Each p As IPlugIn In PlugIns
                 p.SelectedGraphElementsChanged(sel)
             Next
@@ -231,7 +233,7 @@ Namespace RKVView
             End If
         End Sub
 
-        ''' <summary>The element's theme values plus the values published for its RKV id.</summary>
+        ''' <summary>The element's theme values plus the values published for its RKV id, owned by its node as its theme values are.</summary>
         Public Shared Function WithCollectedData(ByVal b As ISHGBase) As ISHTypeDescriptor
             Dim node As ISHGraphNode = DirectCast(b.AttachedObjects, ISHGraphNode)
             Dim td As ISHTypeDescriptor = node.ThemeFieldValues
@@ -239,7 +241,7 @@ Namespace RKVView
                 If pd.Category <> ISHGraphNode.ThemeCategory Then td.RemoveProperty(pd.Name)
             Next
             For Each v As PropertyValue In PlugInManager.Instance.GetCollectedData(b.RKVId).Values
-                td.AddProperty(v.Name, If(String.IsNullOrEmpty(v.DisplayName), v.Name, v.DisplayName), GetType(String), v.Description, Convert.ToString(v.Value), v.Category, Nothing, Nothing, False, True)
+                td.AddProperty(v.Name, If(String.IsNullOrEmpty(v.DisplayName), v.Name, v.DisplayName), GetType(String), v.Description, Convert.ToString(v.Value), v.Category, Nothing, Nothing, False, True, node)
             Next
             Return td
         End Function

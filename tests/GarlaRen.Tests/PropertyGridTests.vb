@@ -43,7 +43,7 @@ Public Class PropertyGridTests
         Return Inner(g).PropertyGrid.RootGridEntry.Children.Cast(Of GridItem).ToDictionary(Function(c) c.Label, Function(c) c.Expanded)
     End Function
 
-    ''' <summary>Publishes room data (category "Raumdaten") for each room, which the host adds on single selection.</summary>
+    ''' <summary>Publishes room data (category "Raumdaten") for each room, which the host adds to the selected rooms.</summary>
     Private Shared Sub PublishRoomData(ParamArray ids As String())
         For Each id As String In ids
             Dim data As New Dictionary(Of String, PropertyValue) From {{"Raumnr", New PropertyValue("Raumnr", id, "", "Raumdaten", "Raumnr", "String")}}
@@ -87,6 +87,20 @@ Public Class PropertyGridTests
     End Sub
 
     <Fact>
+    Public Sub PublishedValuesShowForAWorkplaceAndInAMultiSelection()
+        Dim host = StartHost({}, "W|Arbeitsplatz E.01", "A|Empfang|Nutzung=Büro", "B|Lager|Nutzung=Lager")
+        Dim panel As GarlaRen.PropertyGrid = host.PlugIns.OfType(Of GarlaRen.WPFPropertyDoc).Single.Controls.OfType(Of GarlaRen.PropertyGrid).Single
+        PublishRoomData("W", "A", "B")
+        ' an element with published values only: both grids show them
+        SelectRooms("W")
+        Assert.Equal("W", DirectCast(Grid.SelectedObject, ISHTypeDescriptor)("Raumnr"))
+        Assert.Equal("W", DirectCast(panel.SelectedObject, ISHTypeDescriptor)("Raumnr"))
+        ' rooms never selected alone share their published values too
+        SelectRooms("A", "B")
+        Assert.Equal("**VARIIERT**", DirectCast(Grid.SelectedObject, ISHTypeDescriptor)("Raumnr"))
+    End Sub
+
+    <Fact>
     Public Sub HostGridStaysWhenTheSettingIsOff()
         Dim host = StartHost({"RKVView.Core.UseNewPropertyGrid = false"}, "A|Empfang|Nutzung=Büro")
         Assert.Same(host.PropertyGrid, PlugInManager.Instance.PropertyGrid)
@@ -109,13 +123,16 @@ Public Class PropertyGridTests
     <Fact>
     Public Sub EditWritesEverySelectedRoomIntoTheDrawing()
         StartHost({}, "A|Empfang|Nutzung=Büro;Fläche=24", "B|Lager|Nutzung=Lager;Fläche=16", "C|Flur|Nutzung=Flur;Fläche=9")
+        PublishRoomData("A", "B")
         SelectRooms("A", "B")
         ' the value typed into the grid row (Mono's grid entry takes it as below)
-        Dim row As GridItem = Inner(Grid).PropertyGrid.RootGridEntry.Children(0).GridItems.Cast(Of GridItem).First(Function(g) g.Label = "Fläche")
+        Dim row As GridItem = Inner(Grid).PropertyGrid.RootGridEntry.Children.Cast(Of GridItem).First(Function(c) c.Label = "Themenfelder").GridItems.Cast(Of GridItem).First(Function(g) g.Label = "Fläche")
         Dim setValue = row.GetType.GetMethod("SetValue", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, {GetType(Object), GetType(String).MakeByRefType}, Nothing)
         Assert.True(CBool(setValue.Invoke(row, {"20", Nothing})))
         Dim saved = XMLDoc.Load(XMLDoc.CurrentXMLDoc.XMLPath).GraphDoc.Elements.Cast(Of ISHGBase).ToDictionary(Function(b) b.RKVId, Function(b) DirectCast(b.AttachedObjects, ISHGraphNode).ThemeFieldValues("Fläche"))
         Assert.Equal(New Dictionary(Of String, Object) From {{"A", "20"}, {"B", "20"}, {"C", "9"}}, saved)
+        ' the published values stay out of the file
+        Assert.Equal({"Fläche", "Nutzung"}, Xml.Linq.XDocument.Load(XMLDoc.CurrentXMLDoc.XMLPath).Descendants("Value").Select(Function(v) CStr(v.Attribute("Name"))).Distinct.OrderBy(Function(n) n).ToArray)
     End Sub
 
     <Fact>
