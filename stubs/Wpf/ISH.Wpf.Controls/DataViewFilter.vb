@@ -1,6 +1,6 @@
 ' Stand-in for the framework's WPF DataViewFilter control (assembly ISH.Wpf.Controls), which is not
 ' to be had. It holds a text box; the typed text and ManualFilter together become the RowFilter of
-' the DataView that is set as its ItemsSource.
+' the DataView that is set (or bound) as its ItemsSource, also when a new view is set.
 Namespace ISH.Wpf.Controls
 
     Public Class DataViewFilter
@@ -14,7 +14,18 @@ Namespace ISH.Wpf.Controls
             AddHandler m_Text.TextChanged, Sub() ApplyFilter()
         End Sub
 
+        Public Shared ReadOnly ItemsSourceProperty As System.Windows.DependencyProperty =
+            System.Windows.DependencyProperty.Register("ItemsSource", GetType(System.Data.DataView), GetType(DataViewFilter),
+                New System.Windows.PropertyMetadata(Nothing, Sub(d, e) DirectCast(d, DataViewFilter).ApplyFilter()))
+
         Public Property ItemsSource As System.Data.DataView
+            Get
+                Return CType(GetValue(ItemsSourceProperty), System.Data.DataView)
+            End Get
+            Set(value As System.Data.DataView)
+                SetValue(ItemsSourceProperty, value)
+            End Set
+        End Property
 
         Public Property ManualFilter As String
             Get
