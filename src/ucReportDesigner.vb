@@ -476,9 +476,8 @@ Public Class ucReportDesigner
             Case TEMPLATETYPE_EXCEL.ToLower
                 panExcelDesigner.Visible = True
                 tabWord.Visible = False
-                ' Only one designer is visible at a time. The dataset tree is enabled only in Word
-                ' mode.
-                tvDataSets.Enabled = False
+                ' Only one designer is visible at a time.
+                tvDataSets.Enabled = True
         End Select
     End Sub
 

@@ -25,6 +25,21 @@ Namespace ISH
             CurrentCell = Rows(cm.Position).Cells(column)
         End Sub
 
+        ''' <summary>
+        ''' A right click on a cell asks for that cell's menu through CellContextMenuStripNeeded
+        ''' (starting from the cell's own menu) and shows the menu handed back at the click, as the
+        ''' grid does on .NET (Mono's grid never raises the event).
+        ''' </summary>
+        Protected Overrides Sub OnCellMouseClick(ByVal e As DataGridViewCellMouseEventArgs)
+            MyBase.OnCellMouseClick(e)
+            If e.Button <> MouseButtons.Right OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+            Dim needed As New DataGridViewCellContextMenuStripNeededEventArgs(e.ColumnIndex, e.RowIndex) With {.ContextMenuStrip = Rows(e.RowIndex).Cells(e.ColumnIndex).ContextMenuStrip}
+            OnCellContextMenuStripNeeded(needed)
+            If needed.ContextMenuStrip Is Nothing Then Return
+            Dim cell As Rectangle = GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)
+            needed.ContextMenuStrip.Show(Me, cell.X + e.X, cell.Y + e.Y)
+        End Sub
+
         ''' <summary>Leaving the grid (for a button or a dialog) commits the row being edited to the bound list.</summary>
         Protected Overrides Sub OnLeave(ByVal e As EventArgs)
             MyBase.OnLeave(e)

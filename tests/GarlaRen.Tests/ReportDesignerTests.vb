@@ -134,11 +134,13 @@ Public Class ReportDesignerTests
         rows(1)("WIDTH") = "30"
         Assert.Equal("{{RB_tab_INV(NR|DATUM[30])}}", C(Of TextBox)("tbTable").Text)
 
-        ' the date row offers its formats in the context menu
-        Dim needed As New DataGridViewCellContextMenuStripNeededEventArgs(table.Columns("colTabFormat").Index, 1)
-        Raise(table, "OnCellContextMenuStripNeeded", needed)
-        Dim formats = DirectCast(needed.ContextMenuStrip.Items(0), ToolStripMenuItem)
-        formats.DropDownItems(0).PerformClick()
+        ' a right click on the date row's format cell shows its formats
+        Dim menu As ContextMenuStrip = Nothing
+        AddHandler table.CellContextMenuStripNeeded, Sub(s, e) menu = e.ContextMenuStrip
+        Raise(table, "OnCellMouseClick", New DataGridViewCellMouseEventArgs(table.Columns("colTabFormat").Index, 1, 2, 2, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
+        Assert.True(menu.Visible)
+        DirectCast(menu.Items(0), ToolStripMenuItem).DropDownItems(0).PerformClick()
+        menu.Close()
         Assert.Equal("{{RB_tab_INV(NR|DATUM(dd.MM.yyyy)[30])}}", C(Of TextBox)("tbTable").Text)
 
         ' up moves the picked row, the delete column removes one
@@ -189,6 +191,7 @@ Public Class ReportDesignerTests
         C(Of ComboBox)("cmbDataSets").SelectedIndex = 1
         C(Of ComboBox)("cmbDataSets").SelectedIndex = 0
         Assert.Equal({"Raumbuch", "Flächen"}, Nodes("tvDataSets"))
+        Assert.True(C(Of TreeView)("tvDataSets").Enabled)
         Assert.Equal({"Liste", "Vorlage"}, Nodes("tvTemplates").OrderBy(Function(x) x))
         Dim tree = C(Of TreeView)("tvDataSets")
         Dim tabs = C(Of TabControl)("tabExcelTables")
