@@ -472,7 +472,7 @@ Public Class GenericExtensions
 
                                                    ' The file is written beside the current document,
                                                    ' named after it with a time stamp suffix.
-                                                   IFC.WriteIfc((Path.Combine(Path.GetDirectoryName(XMLDoc.CurrentXMLDoc.XMLPath), Path.GetFileNameWithoutExtension(XMLDoc.CurrentXMLDoc.XMLPath)) + "_" + Now.ToString("yyyyMMddmmss") + ".ifc").Replace(".rkvv", ""))
+                                                   IFC.WriteIfc((Path.Combine(Path.GetDirectoryName(XMLDoc.CurrentXMLDoc.XMLPath), Path.GetFileNameWithoutExtension(XMLDoc.CurrentXMLDoc.XMLPath)) + "_" + Now.ToString("yyyyMMddHHmmss") + ".ifc").Replace(".rkvv", ""))
                                                Catch ex As Exception
                                                    ShowError(GetType(GenericExtensions), "Fehler beim Schreiben der IFC Daten!", ex)
                                                End Try

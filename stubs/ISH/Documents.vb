@@ -35,13 +35,16 @@ Namespace ISH.BLL.Documents
             Project
         End Enum
 
-        Private Shared Function DateText(ByVal d As Date?) As Object
-            Return If(d.HasValue, CObj(d.Value.ToString("dd.MM.yyyy")), DBNull.Value)
+        ''' <summary>A date as T_DOC_EXT keeps it: dd.MM.yyyy, or empty text as the panel writes it (its edit reads the dates as text).</summary>
+        Private Shared Function DateText(ByVal d As Date?) As String
+            Return If(d.HasValue, d.Value.ToString("dd.MM.yyyy"), "")
         End Function
 
         ''' <summary>
         ''' Copies the document's file into the document folder and records it in ixDoc and
-        ''' T_DOC_EXT; returns the new ixDoc id.
+        ''' T_DOC_EXT; with a reminder date it also makes the link's reminder appointment (area
+        ''' "Allgemeine Dokumente", kind "Dokumente", where an edit of the link finds it) for the
+        ''' document's mail addresses. Returns the new ixDoc id.
         ''' </summary>
         Public Shared Function AddDocument(ByVal doc As Document, ByVal ds As ISHDataSource, ByVal manager As ISH.PlugInLib.PlugInManager, ByVal userId As Integer) As Integer
             Dim folder As String = PropertyService.Get("RKVView.Documents.DocumentFolder", IO.Path.Combine(IO.Path.GetTempPath(), "RKVView", "Documents"))
@@ -61,6 +64,14 @@ Namespace ISH.BLL.Documents
                  ds.GetNewParameter("@docid", doc.ID), ds.GetNewParameter("@bez", doc.Description), ds.GetNewParameter("@az", doc.AZ),
                  ds.GetNewParameter("@datv", DateText(doc.DateContract)), ds.GetNewParameter("@datb", DateText(doc.DateBegin)),
                  ds.GetNewParameter("@date", DateText(doc.DateEnd)), ds.GetNewParameter("@datr", DateText(doc.DateReminder))})
+            If doc.DateReminder.HasValue Then
+                ' the text as the edit of a link builds it: Bezeichnung or name, AZ, Kurzinfo
+                Dim text As String = If(String.IsNullOrEmpty(doc.Description), doc.Name, doc.Description)
+                If Not String.IsNullOrEmpty(doc.AZ) Then text &= " AZ: " & doc.AZ
+                If Not String.IsNullOrEmpty(doc.Tooltip) Then text &= " Kurzinfo: " & doc.Tooltip
+                FMTerminLayer.SaveTermin(ds, "Dokumente", text, "Allgemeine Dokumente", doc.DateReminder, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, doc.ID, "", "Dokumente",
+                                         String.Join(";", doc.Mails), "", "", "", "", "", "", "", 0, 0, 0, 0)
+            End If
             Return doc.ID
         End Function
 

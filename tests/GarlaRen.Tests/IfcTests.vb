@@ -32,6 +32,9 @@ Public Class IfcTests
     <Fact>
     Public Sub ExportWritesOneSpacePerRoomWithItsStoreyAndProperties()
         Start()
+        ' named after the drawing and the export's date and time
+        Dim stamp As String = Regex.Match(IO.Path.GetFileName(ExportedFile()), "^test_(\d{14})\.ifc$").Groups(1).Value
+        Assert.InRange(Date.ParseExact(stamp, "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture), Now.AddMinutes(-1), Now)
         Dim text As String = IO.File.ReadAllText(ExportedFile())
         Assert.StartsWith("ISO-10303-21;", text)
         Assert.Contains("FILE_SCHEMA(('IFC2X3'));", text)

@@ -147,7 +147,7 @@ Public Class ServerFilesTests
                 CType(c("cmbWords"), ComboBox).SelectedValue = 2
                 c("txtMail2").Text = "keine Adresse"
                 ok("txtMail2")
-                c("txtMail2").Text = ""
+                c("txtMail2").Text = "zweite@example.org"
                 c("txtDatErinnerung").Text = "31.12.2026"
                 ok("txtMail2")
             End Sub)
@@ -159,6 +159,12 @@ Public Class ServerFilesTests
         Assert.Equal("1|2|31.12.2026", Value("SELECT categoryid, wid, datum_erinnerung FROM t_doc_ext WHERE docid = 6"))
         Assert.True(IO.File.Exists(IO.Path.Combine(TestEnv.Dir, "docs", "Angebot.pdf")))
         Assert.Contains("Verträge:Angebot 2026", Shown())
+        ' the reminder's appointment, for both addresses; an edit of the date moves it
+        Dim appointments As String = "SELECT count(*), min(text), min(to_char(datum, 'YYYY-MM-DD')), min(mail) FROM rkvview.t_termine WHERE zu_id = 6 AND bereich = 'Allgemeine Dokumente' AND typ = 'Dokumente'"
+        Assert.Equal("1|Angebot|2026-12-31|test@example.org;zweite@example.org", Value(appointments))
+        SelectLink("Angebot 2026")
+        Edit("Datum Erinnerung", "15.01.2027")
+        Assert.Equal("1|Angebot|2027-01-15|test@example.org;zweite@example.org", Value(appointments))
     End Sub
 
     <Fact>
