@@ -373,7 +373,7 @@ Public Class ApplixAssets
 
         Catch ex1 As System.Threading.ThreadAbortException
         Catch ex As Exception
-
+            LogHandler.LogError(GetType(ApplixAssets), "Fehler beim publizieren der ApplixAssets Daten.", ex)
         End Try
     End Sub
 

@@ -61,6 +61,8 @@ Public Class FDocAdd
                 cmbWords.Enabled = False
             End If
         Catch ex As Exception
+            cmbWords.DataSource = Nothing
+            cmbWords.Enabled = False
         End Try
     End Sub
 
@@ -101,6 +103,7 @@ Public Class FDocAdd
                 SetError(cmbKategories, "Bitte wählen Sie eine Kategorie aus.")
                 e.Cancel = True
             ElseIf Not TypeOf cmbWords.SelectedValue Is Integer Then
+                SetError(cmbKategories, String.Empty)
                 SetError(cmbWords, "Bitte wählen Sie eine Unterkategorie aus.")
                 e.Cancel = True
             Else
@@ -209,6 +212,7 @@ Public Class FDocAdd
             txtFile.Tag = ofd.FileName
             txtFile.Text = IO.Path.GetFileNameWithoutExtension(ofd.FileName)
         End If
+        ofd.Dispose()
     End Sub
 #End Region
 

@@ -65,6 +65,7 @@ Public Class FSysMsgList
                             row.Row("USERS") = DBNull.Value
                         End If
                     End If
+                    fSelUsr.Dispose()
                 Case colGroups.Index
                     Dim fSelGrp As New FSelectNewUser(m_ds, "ixGroup", "ID", "Name,Remark", "Name,Beschreibung", "Name", "Group")
                     fSelGrp.SelectedIds = row("GROUPS").ToString
@@ -74,6 +75,7 @@ Public Class FSysMsgList
                             row.Row("GROUPS") = DBNull.Value
                         End If
                     End If
+                    fSelGrp.Dispose()
                 Case colDOXGroups.Index
                     Dim fSelDOXGrp As New FSelectNewUser(m_ds, "TORTERIO_DOX.GROUPS", "ID", "Name,Description", "Name,Beschreibung", "Name", "DoxGroup")
                     fSelDOXGrp.SelectedIds = row("DOXGROUPS").ToString
@@ -83,6 +85,7 @@ Public Class FSysMsgList
                             row.Row("DOXGROUPS") = DBNull.Value
                         End If
                     End If
+                    fSelDOXGrp.Dispose()
             End Select
         End If
     End Sub

@@ -249,16 +249,24 @@ Public Class GenericExtensions
 
         If File.Exists(f) Then
             Dim s As String = File.ReadAllText(f)
-            Dim decryptedpwd As String = AESCrypto.DecryptByPassword(s, CryptoPwd, CryptoSalt)
+            Dim decryptedpwd As String
+            Try
+                ' SaveCloudService protects the file with the current user's data protection.
+                decryptedpwd = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(s), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+            Catch ex As Exception
+                ' A file saved before that is encrypted with the fixed password and salt.
+                decryptedpwd = AESCrypto.DecryptByPassword(s, CryptoPwd, CryptoSalt)
+            End Try
             ' An empty result from decryption is taken to mean the file holds plain text, which is
             ' then parsed as it stands.
             If decryptedpwd = String.Empty Then
                 decryptedpwd = s
             End If
             ' The decrypted text holds URL, user name and password separated by ";", in the order
-            ' SaveCloudService writes them. Fewer than three parts throws
-            ' IndexOutOfRangeException, which is not caught here and fails the constructor.
-            Dim sarr() As String = decryptedpwd.Split(";")
+            ' SaveCloudService writes them; the password, the last part, may itself hold ";".
+            ' Fewer than three parts throws IndexOutOfRangeException, which is not caught here and
+            ' fails the constructor.
+            Dim sarr() As String = decryptedpwd.Split(New Char() {";"c}, 3)
             CloudServices.CloudServices.Register(sarr(0), sarr(1), sarr(2))
         End If
 
@@ -295,8 +303,8 @@ Public Class GenericExtensions
                 Directory.CreateDirectory(Path.GetDirectoryName(f))
             End If
             ' This is the format InitializeCloudService reads back: URL;UserName;Password,
-            ' encrypted.
-            File.WriteAllText(f, AESCrypto.EncryptByPassword(cloudData, CryptoPwd, CryptoSalt))
+            ' protected for the current user.
+            File.WriteAllText(f, Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(cloudData), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
         End If
     End Sub
 
@@ -682,17 +690,17 @@ Public Class GenericExtensions
                 If Not m_Extensions.ContainsKey(ProvidedName_RoomListReportt) AndAlso secPolicy.AllowRead Then
                     m_Extensions.Add(ProvidedName_RoomListReportt, New AbstractPlugInUC)
 
-                End If
-                Dim mainMenu = CType(e.ExtensionPoint, MenuStrip)
-                If m_SettingsMenuItem Is Nothing Then
-                    RegisterSettingsMenuItem(mainMenu)
-                End If
+                    Dim mainMenu = CType(e.ExtensionPoint, MenuStrip)
+                    If m_SettingsMenuItem Is Nothing Then
+                        RegisterSettingsMenuItem(mainMenu)
+                    End If
 
-                If m_SettingsMenuItem.HasDropDownItems Then
-                    m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
-                End If
+                    If m_SettingsMenuItem.HasDropDownItems Then
+                        m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
+                    End If
 
-                m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuRaumbuchBericht")), My.Resources.Report, AddressOf OnOpenReport)
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuRaumbuchBericht")), My.Resources.Report, AddressOf OnOpenReport)
+                End If
 
 
             End If
@@ -709,18 +717,18 @@ Public Class GenericExtensions
                 ' The VELDALIX key needs both read and write permission.
                 If Not m_Extensions.ContainsKey(ProvidedName_VELDALIXInventarVergleich) AndAlso secPolicy.AllowRead AndAlso secPolicy.AllowWrite Then
                     m_Extensions.Add(ProvidedName_VELDALIXInventarVergleich, New AbstractPlugInUC)
-                End If
-                Dim mainMenu = CType(e.ExtensionPoint, MenuStrip)
-                If m_SettingsMenuItem Is Nothing Then
-                    RegisterSettingsMenuItem(mainMenu)
-                End If
+                    Dim mainMenu = CType(e.ExtensionPoint, MenuStrip)
+                    If m_SettingsMenuItem Is Nothing Then
+                        RegisterSettingsMenuItem(mainMenu)
+                    End If
 
-                If m_SettingsMenuItem.HasDropDownItems Then
-                    m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
-                End If
+                    If m_SettingsMenuItem.HasDropDownItems Then
+                        m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
+                    End If
 
-                m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste")), My.Resources.Report, AddressOf OnOpenVELDALIXExport)
-                m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl")), My.Resources.Report, Sub() VELDALIXInventarVergleich())
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste")), My.Resources.Report, AddressOf OnOpenVELDALIXExport)
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl")), My.Resources.Report, Sub() VELDALIXInventarVergleich())
+                End If
 
             End If
         Catch ex As Exception
@@ -1015,69 +1023,70 @@ Public Class GenericExtensions
     Public Sub VELDALIXInventarVergleich()
         Dim dlgSave As New SaveFileDialog()
         dlgSave.Filter = "(Excel Files|*.xls;*.xlsx;*.xlsm)"
-        Dim pkg As New OfficeOpenXml.ExcelPackage
+        Using pkg As New OfficeOpenXml.ExcelPackage
 
-        ' Sheet 1 lists furniture with no inventory number or one shorter than 8 characters.
-        Dim SQL As String = "select * from QRR_MOEBEL qrr " +
-                    "where IsNull(qrr.Inventarnummer,'') = '' or len(qrr.Inventarnummer) < 8"
-        Dim dt As DataTable = m_datasource.RunQuery(SQL)
-        pkg.Workbook.Worksheets.Add("Plan_keine_InventarNr").Cells("a1").LoadFromDataTable(dt, True)
+            ' Sheet 1 lists furniture with no inventory number or one shorter than 8 characters.
+            Dim SQL As String = "select * from QRR_MOEBEL qrr " +
+                        "where IsNull(qrr.Inventarnummer,'') = '' or len(qrr.Inventarnummer) < 8"
+            Dim dt As DataTable = m_datasource.RunQuery(SQL)
+            pkg.Workbook.Worksheets.Add("Plan_keine_InventarNr").Cells("a1").LoadFromDataTable(dt, True)
 
-        ' Sheet 2 lists valid numbers used by more than one furniture item, sorted so duplicates
-        ' sit together.
-        SQL = "select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and qrr.Inventarnummer in (select Inventarnummer " +
-                "from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 group by Inventarnummer " +
-                "having count(inventarnummer)>1 ) order by Inventarnummer"
-        dt = m_datasource.RunQuery(SQL)
-        pkg.Workbook.Worksheets.Add("Plan_doppelte_InventarId").Cells("a1").LoadFromDataTable(dt, True)
-
-
-        ' Sheet 3 lists list entries without a matching valid plan number, excluding those marked
-        ' 'ausgeschieden'. Inventar is converted to int and back to text for the match, so it must
-        ' be numeric and leading zeros drop out: "00012345" is compared as "12345".
-        SQL = "select inv2021.*" +
-           " from [DI].[INVENTAR_2021] inv2021 left join (select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 ) qrr on lower(convert(int,inv2021.Inventar))=convert(nvarchar(200),qrr.Inventarnummer)" +
-           " where qrr.Inventarnummer is null and inv2021.zugeordnet <> 'ausgeschieden'"
-        dt = m_datasource.RunQuery(SQL)
-        pkg.Workbook.Worksheets.Add("Inventar_nicht_im_Plan").Cells("a1").LoadFromDataTable(dt, True)
+            ' Sheet 2 lists valid numbers used by more than one furniture item, sorted so duplicates
+            ' sit together.
+            SQL = "select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and qrr.Inventarnummer in (select Inventarnummer " +
+                    "from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 group by Inventarnummer " +
+                    "having count(inventarnummer)>1 ) order by Inventarnummer"
+            dt = m_datasource.RunQuery(SQL)
+            pkg.Workbook.Worksheets.Add("Plan_doppelte_InventarId").Cells("a1").LoadFromDataTable(dt, True)
 
 
-        ' Sheet 4 lists plan items with a valid number that is not in the list.
-        SQL = "select qrr.*" +
-         " from (select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 ) qrr left join [DI].[INVENTAR_2021] inv2021 on lower(convert(int,inv2021.Inventar))=convert(nvarchar(200),qrr.Inventarnummer)" +
-         " where inv2021.Inventar is null "
-        dt = m_datasource.RunQuery(SQL)
-        pkg.Workbook.Worksheets.Add("Inventar_nicht_in_Liste").Cells("a1").LoadFromDataTable(dt, True)
+            ' Sheet 3 lists list entries without a matching valid plan number, excluding those marked
+            ' 'ausgeschieden'. Inventar is converted to int and back to text for the match, so it must
+            ' be numeric and leading zeros drop out: "00012345" is compared as "12345".
+            SQL = "select inv2021.*" +
+               " from [DI].[INVENTAR_2021] inv2021 left join (select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 ) qrr on lower(convert(int,inv2021.Inventar))=convert(nvarchar(200),qrr.Inventarnummer)" +
+               " where qrr.Inventarnummer is null and inv2021.zugeordnet <> 'ausgeschieden'"
+            dt = m_datasource.RunQuery(SQL)
+            pkg.Workbook.Worksheets.Add("Inventar_nicht_im_Plan").Cells("a1").LoadFromDataTable(dt, True)
 
 
-        ' Sheet 5 lists matched items whose plan room number (TUERSNR) differs from the list room,
-        ' skipping 'ausgeschieden' and items without a room.
-        SQL = "select raum.RKV_ID as PLAN_RKV_ID, raum.TUERSNR as PLAN_RAUM, qrr.ZU_RAUM_ID, inv2021.*" +
-            " from [DI].[INVENTAR_2021] inv2021 inner join (select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 ) qrr on lower(convert(int,inv2021.Inventar))=convert(nvarchar(200),qrr.Inventarnummer)" +
-            " inner join QRR_RAUM raum on qrr.ZU_RAUM_ID=raum.RKV_ID where inv2021.zugeordnet <> 'ausgeschieden' and qrr.ZU_RAUM_ID <> '' and raum.TUERSNR <> inv2021.Raum order by raum.RKV_ID"
-        dt = m_datasource.RunQuery(SQL)
-        pkg.Workbook.Worksheets.Add("Inventar_zusammen_Raum_ungleich").Cells("a1").LoadFromDataTable(dt, True)
+            ' Sheet 4 lists plan items with a valid number that is not in the list.
+            SQL = "select qrr.*" +
+             " from (select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 ) qrr left join [DI].[INVENTAR_2021] inv2021 on lower(convert(int,inv2021.Inventar))=convert(nvarchar(200),qrr.Inventarnummer)" +
+             " where inv2021.Inventar is null "
+            dt = m_datasource.RunQuery(SQL)
+            pkg.Workbook.Worksheets.Add("Inventar_nicht_in_Liste").Cells("a1").LoadFromDataTable(dt, True)
 
 
-        ' Sheet 6 lists items with a valid number but no room assigned.
-        SQL = "select * from QRR_MOEBEL qrr " +
-                    "where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 and isnull(qrr.zu_raum_id,'')=''"
-        dt = m_datasource.RunQuery(SQL)
-        pkg.Workbook.Worksheets.Add("Plan_ZuRaumId_leer").Cells("a1").LoadFromDataTable(dt, True)
+            ' Sheet 5 lists matched items whose plan room number (TUERSNR) differs from the list room,
+            ' skipping 'ausgeschieden' and items without a room.
+            SQL = "select raum.RKV_ID as PLAN_RKV_ID, raum.TUERSNR as PLAN_RAUM, qrr.ZU_RAUM_ID, inv2021.*" +
+                " from [DI].[INVENTAR_2021] inv2021 inner join (select * from QRR_MOEBEL qrr where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 ) qrr on lower(convert(int,inv2021.Inventar))=convert(nvarchar(200),qrr.Inventarnummer)" +
+                " inner join QRR_RAUM raum on qrr.ZU_RAUM_ID=raum.RKV_ID where inv2021.zugeordnet <> 'ausgeschieden' and qrr.ZU_RAUM_ID <> '' and raum.TUERSNR <> inv2021.Raum order by raum.RKV_ID"
+            dt = m_datasource.RunQuery(SQL)
+            pkg.Workbook.Worksheets.Add("Inventar_zusammen_Raum_ungleich").Cells("a1").LoadFromDataTable(dt, True)
 
 
-        If dlgSave.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-            Dim fileName As String = dlgSave.FileName
-            ' The old file is deleted first because FileMode.OpenOrCreate does not truncate; a
-            ' shorter package written over a longer file would leave the old trailing bytes
-            ' behind.
-            If System.IO.File.Exists(fileName) Then
-                System.IO.File.Delete(fileName)
+            ' Sheet 6 lists items with a valid number but no room assigned.
+            SQL = "select * from QRR_MOEBEL qrr " +
+                        "where isnull(qrr.Inventarnummer ,'') <> '' and len(qrr.Inventarnummer) = 8 and isnull(qrr.zu_raum_id,'')=''"
+            dt = m_datasource.RunQuery(SQL)
+            pkg.Workbook.Worksheets.Add("Plan_ZuRaumId_leer").Cells("a1").LoadFromDataTable(dt, True)
+
+
+            If dlgSave.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                Dim fileName As String = dlgSave.FileName
+                ' The old file is deleted first because FileMode.OpenOrCreate does not truncate; a
+                ' shorter package written over a longer file would leave the old trailing bytes
+                ' behind.
+                If System.IO.File.Exists(fileName) Then
+                    System.IO.File.Delete(fileName)
+                End If
+                Using fs As New FileStream(dlgSave.FileName, FileMode.OpenOrCreate)
+                    pkg.SaveAs(fs)
+                End Using
             End If
-            Using fs As New FileStream(dlgSave.FileName, FileMode.OpenOrCreate)
-                pkg.SaveAs(fs)
-            End Using
-        End If
+        End Using
 
 
     End Sub

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Searches LAG room data by room key, room id, database id, usage or property name. It returns
+''' Searches LAG room data by room key, room-book number, room id, database id, usage or property name. It returns
 ''' only rooms whose id passes the DataSearch project check.
 ''' </summary>
 Public Class LAGRaumdatenSearchProvider
@@ -53,9 +53,11 @@ Public Class LAGRaumdatenSearchProvider
             ' Matches the object on the first 6 characters and on characters 8 to 10 of the
             ' room id. For "??????-???-..." that is the group after the first dash.
             strSQL &= "left join t_objekt as obj on left(vr.rkv_id,6)=obj.liegid and substring(vr.rkv_id,8,3)=obj.[objid]" & vbCrLf
+            strSQL &= "left join QRR_RAUM as qrr on vr.rkv_id = qrr.rkv_id" & vbCrLf
             ' Each filter is skipped when its parameter is NULL, so leaving every field empty
             ' returns all rooms.
             strSQL &= "where ( (vr.RAUM_SCHL like @tsnr or @tsnr is null) and " & vbCrLf
+            strSQL &= "(qrr.RAUMBUCHNUMMER like @rbnr or @rbnr is null) and " & vbCrLf
             strSQL &= "(vr.RKV_ID like @rkvid or @rkvid is null) and " & vbCrLf
             strSQL &= "(vr.raum_id like @dbid or @dbid is null) and " & vbCrLf
             strSQL &= "(vr.RAUM_NAME like @nutzung or @nutzung is null) and" & vbCrLf
@@ -77,6 +79,7 @@ Public Class LAGRaumdatenSearchProvider
             erg.Columns.Add(New ISH.Search.SearchResultColumn("RAUM_ID", "RAUM ID (DB)", GetType(String)))
             ' Parameters that are not supplied stay DBNull and so disable their filter.
             Dim tsnr As Object = DBNull.Value
+            Dim rbnr As Object = DBNull.Value
             Dim raumid As Object = DBNull.Value
             Dim rkvid As Object = DBNull.Value
             Dim nutzung As Object = DBNull.Value
@@ -87,6 +90,8 @@ Public Class LAGRaumdatenSearchProvider
                         ' An empty value becomes DBNull, not '', because '' would only match
                         ' empty columns.
                         tsnr = IIf(s.Value = String.Empty, DBNull.Value, s.Value)
+                    Case "RBNR"
+                        rbnr = IIf(s.Value = String.Empty, DBNull.Value, s.Value)
                     Case "DBID"
                         raumid = IIf(s.Value = String.Empty, DBNull.Value, s.Value)
                     Case "RKVID"
@@ -100,6 +105,7 @@ Public Class LAGRaumdatenSearchProvider
             ' These names must match the placeholders in the SQL text.
             Dim paras As New List(Of System.Data.Common.DbParameter)
             paras.Add(m_ds.GetNewParameter("@tsnr", tsnr))
+            paras.Add(m_ds.GetNewParameter("@rbnr", rbnr))
             paras.Add(m_ds.GetNewParameter("@dbid", raumid))
             paras.Add(m_ds.GetNewParameter("@rkvid", rkvid))
             paras.Add(m_ds.GetNewParameter("@nutzung", nutzung))

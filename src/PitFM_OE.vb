@@ -141,16 +141,16 @@ Public Class PitFM_OE
                     ' The first 14 characters of each room plan ID are matched against
                     ' floorids. floorids is inserted verbatim, so it must already be a valid
                     ' SQL IN list.
-                    qry += "where left(ra.raum_planid,14) in (" & floorids & ")"
+                    qry += "where left(ra.raum_planid,14) in (" & floorids & ")" + vbCrLf
+                    qry += "order by ra.raum_planid"
 
                     Dim dt As DataTable = m_ds.RunQuery(qry)
 
                     Dim PubName As String = "PitFM Organisationseinheiten"
                     Dim PubGroup As String = "Flächenutzung"
 
-                    ' Rows are grouped only while they arrive consecutively for the same room,
-                    ' because a change of rkvid publishes the collected dictionary and starts
-                    ' a new one.
+                    ' A change of rkvid publishes the collected dictionary and starts a new one;
+                    ' the query orders by room, so each room's rows arrive together.
                     Dim count As Integer = 0
                     Dim lastkey As String = ""
                     Dim dic As New Dictionary(Of String, ISH.PropertyValue)

@@ -111,7 +111,7 @@ Public Class PropertyGrid
     ''' <returns>Die ausgewählten Objekte</returns>
     Public Property SelectedObjects() As Object() Implements IPropertyGrid.SelectedObjects
         Get
-            Return m_PropGrid.SelectedObject
+            Return m_PropGrid.PropertyGrid.SelectedObjects
         End Get
         Set(ByVal value As Object())
             ' The grid content is always rebuilt from the drawing's current selection.
@@ -242,9 +242,10 @@ Public Class PropertyGrid
         If XMLDoc.CurrentXMLDoc IsNot Nothing AndAlso XMLDoc.CurrentXMLDoc.GraphDoc IsNot Nothing Then
             Dim fmSnapP As New FSnapPointMode(XMLDoc.CurrentXMLDoc.GraphDoc)
             fmSnapP.SnapMode = XMLDoc.CurrentXMLDoc.GraphDoc.SnapMode
-            If fmSnapP.ShowDialog() Then
+            If fmSnapP.ShowDialog() = DialogResult.OK Then
                 XMLDoc.CurrentXMLDoc.GraphDoc.SnapMode = fmSnapP.SnapMode
             End If
+            fmSnapP.Dispose()
         End If
     End Sub
 
@@ -311,6 +312,7 @@ Public Class PropertyGrid
                 Dim SingleSelect As Integer
                 If m_SelectedObject IsNot Nothing Then
                     Dim ObjectBase As ISHGBase = TryCast(m_SelectedObject, ISHGBase)
+                    SingleSelect = DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects, ArrayList).Count
                 End If
                 Select Case SingleSelect
                     Case 1

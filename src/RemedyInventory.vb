@@ -122,7 +122,7 @@ Public Class RemedyInventory : Implements ISH.PlugInLib.IPlugIn
                     m_Pthread = Nothing
                 End If
                 ' XMLDocChanged returns right after Start, so the query runs on the worker thread.
-                m_Pthread = new Threading.Thread(AddressOf PublishInfo)
+                m_Pthread = new Threading.Thread(AddressOf PublishInfo) With {.IsBackground = True}
                 m_Pthread.Start()
             End If
         Catch ex As Exception
@@ -158,7 +158,9 @@ Public Class RemedyInventory : Implements ISH.PlugInLib.IPlugIn
             ' Keeps only items without an end date, skips RAUMNR_DESK and skips employees without
             ' a Klappe.
             sql +="where (itemsp.END_DATE is null and itemsp.GEWERK_ID=196) and ap.RKV_ID <> 'RAUMNR_DESK'  and LEN(ISNULL(tel.klappe,''))>0"&vbCrLf
-            sql +="order by tel.Vorname + '_' + tel.Nachname + '_' + rm.BENUTZERCODE,r.NODENAME"&vbCrLf
+            sql +="and left(ap.RKV_ID,14) in (" & FloorkeyList & ")"&vbCrLf
+            ' Rows of one location come together, so that each location is published once.
+            sql +="order by ap.RKV_ID,tel.Vorname + '_' + tel.Nachname + '_' + rm.BENUTZERCODE,r.NODENAME"&vbCrLf
 
             
 
@@ -170,12 +172,11 @@ Public Class RemedyInventory : Implements ISH.PlugInLib.IPlugIn
             Dim firstrow As Boolean = True
             for each row as DataRow in data.Rows
                 Dim newstandort As String = CStr(row("RKV_ID"))
-                ' A location is published only when RKV_ID changes between consecutive rows, so
-                ' its rows are collected together only where the row order keeps them next to each
-                ' other.
+                ' A location is published when RKV_ID changes between consecutive rows; the query
+                ' orders by RKV_ID, so all of its rows are collected together.
                 If laststandort <> newstandort AndAlso firstrow = False  Then
                     'Daten veröffentlichen
-                    PlugInManager.PublishInformation("GarlaRen.DRARALIODataCollector","SAPInventory",laststandort, properties)
+                    PlugInManager.PublishInformation("GarlaRen.DRARALIODataCollector","REMEDYInventory",laststandort, properties)
 
                     ' The new location starts again at index zero, so its first row adds
                     ' REMEDYNode.
@@ -213,7 +214,7 @@ Public Class RemedyInventory : Implements ISH.PlugInLib.IPlugIn
         Catch ex As Threading.ThreadAbortException
          
         Catch ex As Exception
-
+            LogHandler.LogError(GetType(RemedyInventory), "Error while publishing values.", ex)
         End Try
         
     End Sub

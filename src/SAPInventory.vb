@@ -267,7 +267,7 @@ Public Class SAPInventory
         Catch ex As Threading.ThreadAbortException
 
         Catch ex As Exception
-
+            LogHandler.LogError(GetType(SAPInventory), "Fehler beim publizieren der SAP Inventar Daten.", ex)
         End Try
     End Sub
 

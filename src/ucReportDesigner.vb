@@ -68,6 +68,7 @@ Public Class ucReportDesigner
     ''' Row picked in adgTable for moving. btnUp and btnDown are enabled from it.
     ''' </summary>
     Private m_CurrentRowIndex As Integer
+    Private m_FormatMenuStrip As ContextMenuStrip
     Private m_SelectedDataSet As DataRowView
     Private m_LastDataType As String = String.Empty
     Private m_SingleFieldString As String = ""
@@ -334,6 +335,8 @@ Public Class ucReportDesigner
                     nameOfType = "Datum"
                 Case "int"
                     nameOfType = "Ganzzahl"
+                Case Else
+                    nameOfType = "Andere"
             End Select
             row("DATATYPE_NAME") = nameOfType
         Next
@@ -592,7 +595,10 @@ Public Class ucReportDesigner
             Dim datatype As String = drv("DATATYPE").ToString.ToLower
             If datatype = "dat" OrElse datatype = "dez" Then
                 If e.ContextMenuStrip Is Nothing Then
-                    e.ContextMenuStrip = New ContextMenuStrip
+                    ' The strip built for the previous request is released before a new one.
+                    If m_FormatMenuStrip IsNot Nothing Then m_FormatMenuStrip.Dispose()
+                    m_FormatMenuStrip = New ContextMenuStrip
+                    e.ContextMenuStrip = m_FormatMenuStrip
                     Dim formatMenu As New ToolStripMenuItem("Format")
                     AddHandler formatMenu.DropDownItemClicked, AddressOf FormatItemClicked
 
@@ -1545,6 +1551,9 @@ Public Class ucReportDesigner
         'remove Row
         If e.ColumnIndex = adgTable.Columns("colDelete").Index Then
             m_WordTable.Rows.RemoveAt(e.RowIndex)
+            ' The current row stays inside the table, so that Up and Down move an existing row.
+            m_CurrentRowIndex = Math.Min(m_CurrentRowIndex, m_WordTable.Rows.Count - 1)
+            EnableSortButtons()
         End If
     End Sub
 

@@ -332,8 +332,8 @@ Public Class ucServerFiles
             ' signed in.
             If (row("UID") = m_UID And m_Secpolicy.GroupLevel >= 500 OrElse m_Secpolicy.GroupLevel <= 100) And
                     m_Secpolicy.AllowWrite = True Then
-                ' This check sets only the delete button and whether Bezeichnung is read-only. The
-                ' other editable fields below are added with read-only set to False.
+                ' This check sets the delete button and whether the editable fields below are
+                ' read-only.
                 cmdDelete.Enabled = True
                 LabelReadOnly = False
             Else
@@ -351,37 +351,37 @@ Public Class ucServerFiles
                 .ItemSet(0).Add("ID", row, "ID", True, strEigensch, "Dokumenten ID zur eindeutigen Identifikation.", True, "")
                 .ItemSet(0).Add("Name", row, "Name", True, strEigensch, "Name der Verknüpfung.", True, "Name")
                 .ItemSet(0).Add("Bezeichnung", row, "Label", LabelReadOnly, strEigensch, "Benennung der Verknüpfung.", True, "Label")
-                .ItemSet(0).Add("Kurzinfo", row, "Tooltip", False, strEigensch, "Kurzinfo zur Beschreibung. (Tooltip)", True, "Tooltip")
+                .ItemSet(0).Add("Kurzinfo", row, "Tooltip", LabelReadOnly, strEigensch, "Kurzinfo zur Beschreibung. (Tooltip)", True, "Tooltip")
 
                 'Kategorie+WordID als Liste befüllen
                 Dim dt As DataTable = m_ds.RunQuery("SELECT Convert(nvarchar,CategoryId) as CategoryId,Category FROM T_DOC_CAT ORDER BY Category")
-                Dim propCatID As New CustomProperty("Kategorie", strEigensch, "", dt, "Category", "CategoryId", False, "CategoryId")
+                Dim propCatID As New CustomProperty("Kategorie", strEigensch, "", dt, "Category", "CategoryId", LabelReadOnly, "CategoryId")
                 propCatID.SelectedValue = row("CategoryId")
                 propCatID.Value = row("Category")
                 .ItemSet(0).Add(propCatID)
 
                 ' Offers only the subcategories of the row's current category. After a category
                 ' change, the grid is rebuilt so this list follows.
-                dt = m_ds.RunQuery("SELECT WID,Word FROM T_DOC_WORDTOCAT WHERE CategoryID=" & row("CategoryId") & " ORDER BY WORD")
-                Dim propWordID As New CustomProperty("Unterkategorie", strEigensch, "", dt, "Word", "WID", False, "WID")
+                dt = m_ds.RunQuery("SELECT WID,Word FROM T_DOC_WORDTOCAT WHERE CategoryID=@catid ORDER BY WORD", {m_ds.GetNewParameter("catid", row("CategoryId"))})
+                Dim propWordID As New CustomProperty("Unterkategorie", strEigensch, "", dt, "Word", "WID", LabelReadOnly, "WID")
                 propWordID.SelectedValue = row("WId")
                 propWordID.Value = row("Word")
                 .ItemSet(0).Add(propWordID)
 
-                Dim Prop As Integer = .ItemSet(0).Add("Beschreibung", row, "Bezeichnung", False, strErweiterteEigensch, "Zusatzbeschreibung.", True, "Bezeichnung")
+                Dim Prop As Integer = .ItemSet(0).Add("Beschreibung", row, "Bezeichnung", LabelReadOnly, strErweiterteEigensch, "Zusatzbeschreibung.", True, "Bezeichnung")
                 .ItemSet(0)(Prop).CustomEditor = New LongTextEditorClass
-                .ItemSet(0).Add("Aktenzeichen", row, "AZ", False, strErweiterteEigensch, "Aktenzeichen für Dokumente.", True, "AZ")
+                .ItemSet(0).Add("Aktenzeichen", row, "AZ", LabelReadOnly, strErweiterteEigensch, "Aktenzeichen für Dokumente.", True, "AZ")
 
-                Prop = .ItemSet(0).Add("Datum Abschluß", row("Datum_Vertrag").ToString, False, strErweiterteEigensch, "Abschlußdatum der Dokumente.", True, "datum_vertrag")
+                Prop = .ItemSet(0).Add("Datum Abschluß", row("Datum_Vertrag").ToString, LabelReadOnly, strErweiterteEigensch, "Abschlußdatum der Dokumente.", True, "datum_vertrag")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
-                Prop = .ItemSet(0).Add("Datum Beginn", row("Datum_Beginn"), False, strErweiterteEigensch, "Gültig ab diesem Datum.", True, "datum_beginn")
+                Prop = .ItemSet(0).Add("Datum Beginn", row("Datum_Beginn"), LabelReadOnly, strErweiterteEigensch, "Gültig ab diesem Datum.", True, "datum_beginn")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
-                Prop = .ItemSet(0).Add("Datum Ende", row("Datum_Ende"), False, strErweiterteEigensch, "Abgelaufen ab diesem Datum.", True, "datum_ende")
+                Prop = .ItemSet(0).Add("Datum Ende", row("Datum_Ende"), LabelReadOnly, strErweiterteEigensch, "Abgelaufen ab diesem Datum.", True, "datum_ende")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
-                Prop = .ItemSet(0).Add("Datum Erinnerung", row("Datum_Erinnerung"), False, strErweiterteEigensch, "Erinnerungsdatum - Erinnerung wird per E-Mail gesendet.", True, "datum_erinnerung")
+                Prop = .ItemSet(0).Add("Datum Erinnerung", row("Datum_Erinnerung"), LabelReadOnly, strErweiterteEigensch, "Erinnerungsdatum - Erinnerung wird per E-Mail gesendet.", True, "datum_erinnerung")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
 
@@ -660,16 +660,15 @@ Public Class ucServerFiles
                                 ByVal Label As String) As Boolean
 
         Try
-            Dim myPars(5) As DbParameter
-            ' UId is set to the current user on every update, which changes who the ownership
-            ' check in ListContentChanged sees as the owner on the next load.
-            Dim strSQL As String = "UPDATE ixDoc SET Label=@label,ToolTip=@tooltip,Words=@words,Categories=@categories,UId=@uid WHERE ID=@id" & vbCrLf
+            Dim myPars(4) As DbParameter
+            ' UId stays as it is, so the owner seen by the check in ListContentChanged does not
+            ' change with an edit.
+            Dim strSQL As String = "UPDATE ixDoc SET Label=@label,ToolTip=@tooltip,Words=@words,Categories=@categories WHERE ID=@id" & vbCrLf
             myPars(0) = m_ds.GetNewParameter("id", ID)
             myPars(1) = m_ds.GetNewParameter("label", Label)
             myPars(2) = m_ds.GetNewParameter("tooltip", Tooltip)
             myPars(3) = m_ds.GetNewParameter("words", Word)
             myPars(4) = m_ds.GetNewParameter("categories", Category)
-            myPars(5) = m_ds.GetNewParameter("uid", m_UID)
             m_ds.ExcecuteNonQuery(strSQL, myPars)
             Return True
         Catch ex As Exception
@@ -725,7 +724,7 @@ Public Class ucServerFiles
         End Try
     End Function
 
-    Public Function UpdateExtendedLinkInfo(ByVal DocId As Integer, ByVal CatID As Integer, ByVal WID As Integer, ByVal Bezeichnung As String, ByVal AZ As String,
+    Public Function UpdateExtendedLinkInfo(ByVal DocId As Integer, ByVal CatID As Object, ByVal WID As Object, ByVal Bezeichnung As String, ByVal AZ As String,
                                            Datum_Vertrag As String, Datum_Beginn As String, Datum_Ende As String, Datum_Erinnerung As String) As Boolean
         Try
             ' DocWID - 2 gives an upper bound of 8, so there are nine slots. These are the nine
@@ -889,15 +888,15 @@ Public Class ucServerFiles
                             If Ext = ".jpg" OrElse Ext = ".png" OrElse Ext = ".bmp" Then
                                 ' The height of 250 matches the fixed 250-pixel preview row in the
                                 ' layout.
-                                Dim fstrem As New FileStream(doc.DestFile, FileMode.Open)
-                                Dim img As Image
-                                img = New Bitmap(fstrem)
-                                ' The Bitmap built from a FileStream needs that stream for as long
-                                ' as it lives. The resized copy made here no longer needs it, so
-                                ' the stream is closed only after this call.
-                                img = PicResizeByHeight(img, 250)
-                                imgPreview.Image = img
-                                fstrem.Close()
+                                Using fstrem As New FileStream(doc.DestFile, FileMode.Open, FileAccess.Read)
+                                    Dim img As Image
+                                    img = New Bitmap(fstrem)
+                                    ' The Bitmap built from a FileStream needs that stream for as
+                                    ' long as it lives. The resized copy made here no longer needs
+                                    ' it, so the stream is closed only after this call.
+                                    imgPreview.Image = PicResizeByHeight(img, 250)
+                                    img.Dispose()
+                                End Using
                             Else
                                 imgPreview.Image = Nothing
                             End If
@@ -1003,18 +1002,18 @@ Public Class ucServerFiles
 
                 ' Both tables are written on every property change, including changes that only
                 ' touched the grid, and the appointment step below also runs each time.
-                UpdateLink(row("ID"), row("Category"), row("Word"), row("Tooltip"), row("Label"))
-                UpdateExtendedLinkInfo(row("ID"), row("CategoryId"), row("WID"), row("Bezeichnung"), row("AZ"), row("datum_vertrag"), row("datum_beginn"), row("datum_ende"), row("datum_erinnerung"))
+                UpdateLink(row("ID"), IIf(IsDBNull(row("Category")), row("Categories"), row("Category")) & "", IIf(IsDBNull(row("Word")), row("Words"), row("Word")) & "", row("Tooltip") & "", row("Label") & "")
+                UpdateExtendedLinkInfo(row("ID"), row("CategoryId"), row("WID"), row("Bezeichnung") & "", row("AZ") & "", row("datum_vertrag") & "", row("datum_beginn") & "", row("datum_ende") & "", row("datum_erinnerung") & "")
                 ' Appointment text is Bezeichnung, or Name if Bezeichnung is empty, followed by "
                 ' AZ: …" and " Kurzinfo: …" when those are set. For example, Name "Vertrag" with
                 ' AZ "12/3" gives "Vertrag AZ: 12/3".
                 Dim tstr As String = IIf(row("Bezeichnung").ToString = String.Empty, row("Name"), row("Bezeichnung"))
 
-                If row("AZ") <> String.Empty Then
+                If row("AZ") & "" <> String.Empty Then
                     tstr &= " AZ: " & row("AZ")
                 End If
 
-                If row("Tooltip") <> String.Empty Then
+                If row("Tooltip") & "" <> String.Empty Then
                     tstr &= " Kurzinfo: " & row("Tooltip")
                 End If
 

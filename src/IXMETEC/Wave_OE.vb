@@ -226,9 +226,9 @@ Public Class Wave_OE
                         kstNames = drOE("Kst_Name").ToString() & " (" & drOE("Kst_Nr").ToString() & ")"
                         kstNamesWProz = drOE("Kst_Name").ToString() & " (" & drOE("Kst_Nr").ToString() & ") (" & drOE("PROZENT").ToString() & "%)"
 
-                        roomAbtName = drOE("Abt_Name").ToString() & " (" & drOE("Abt_NameKurz").ToString() & ")"
-                        abtNames = drOE("Abt_Name").ToString() & " (" & drOE("Abt_NameKurz").ToString() & ")"
-                        abtNamesWProz = drOE("Abt_Name").ToString() & " (" & drOE("Abt_NameKurz").ToString() & ") (" & drOE("PROZENT").ToString() & "%)"
+                        roomAbtName = drOE("Abt_Name").ToString() & If(drOE("Abt_NameKurz").ToString() <> String.Empty, " (" & drOE("Abt_NameKurz").ToString() & ")", "")
+                        abtNames = roomAbtName
+                        abtNamesWProz = roomAbtName & " (" & drOE("PROZENT").ToString() & "%)"
                     End If
 
                     ' Add throws on a duplicate key, so the six property names below must stay
@@ -260,6 +260,10 @@ Public Class Wave_OE
                 PlugInManager.PublishInformation("Eigenschaftenfärbung", ProvidedName, Nothing, Nothing)
                 ' The key Nothing is a general notice that the coloring and labeling plugins
                 ' should reload the newly published properties.
+                PlugInManager.PublishInformation("Beschriften", ProvidedName, Nothing, Nothing)
+            Else
+                ' Nothing new is published; the plugins still reload after the withdrawal above.
+                PlugInManager.PublishInformation("Eigenschaftenfärbung", ProvidedName, Nothing, Nothing)
                 PlugInManager.PublishInformation("Beschriften", ProvidedName, Nothing, Nothing)
             End If
         Catch ex As Exception

@@ -158,10 +158,6 @@ Namespace ISH.ISH2DEngine
                 m_Mode.Value = value
             End Set
         End Property
-
-        Public Shadows Function ShowDialog() As Boolean
-            Return MyBase.ShowDialog() = DialogResult.OK
-        End Function
     End Class
 End Namespace
 

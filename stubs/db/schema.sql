@@ -22,7 +22,7 @@ CREATE SCHEMA IF NOT EXISTS torterio_dox;
 -- ---------------------------------------------------------------------------------------
 
 -- Room view of the drawing data. ApplixAssets (joins on rkv_id), InventorySearchProvider
--- (tuersnr, raumbuchnummer, rkv_id), GenericExtensions (inventory comparison: RKV_ID,
+-- (tuersnr, raumbuchnummer, rkv_id), LAGRaumdatenSearchProvider (raumbuchnummer), GenericExtensions (inventory comparison: RKV_ID,
 -- TUERSNR; Raumbuch plan images: ID, RKV_ID).
 CREATE TABLE qrr_raum (
     id             integer,

@@ -143,8 +143,11 @@ Public Class PropertyGridTests
         SelectRooms("A")
         Dim td As ISHTypeDescriptor = DirectCast(panel.SelectedObject, ISHTypeDescriptor)
         Assert.Equal({"Büro", "24"}, {td("Nutzung"), td("Fläche")})
+        ' one room shows its own values as they are
+        Assert.Same(DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects(0).AttachedObjects, ISHGraphNode).ThemeFieldValues, td)
         SelectRooms("A", "B")
         td = DirectCast(panel.SelectedObject, ISHTypeDescriptor)
+        Assert.Same(td, panel.SelectedObjects.Single)
         Assert.Equal("**VARIIERT**", td("Nutzung"))
         Assert.Null(td.GetProperty("Fläche"))
         host.OpenDrawing(XMLDoc.CurrentXMLDoc.XMLPath)

@@ -143,14 +143,17 @@ Public Class ReportDesignerTests
         menu.Close()
         Assert.Equal("{{RB_tab_INV(NR|DATUM(dd.MM.yyyy)[30])}}", C(Of TextBox)("tbTable").Text)
 
-        ' up moves the picked row, the delete column removes one
+        ' up moves the picked row, the delete column removes one; the last row, picked and deleted,
+        ' leaves nothing to move
         Raise(table, "OnCellMouseDown", New DataGridViewCellMouseEventArgs(1, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
         Raise(C(Of Button)("btnUp"), "OnClick", EventArgs.Empty)
         Assert.Equal("{{RB_tab_INV(DATUM(dd.MM.yyyy)[30]|NR)}}", C(Of TextBox)("tbTable").Text)
-        Raise(table, "OnCellClick", New DataGridViewCellEventArgs(table.Columns("colDelete").Index, 0))
-        Assert.Equal("{{RB_tab_INV(NR)}}", C(Of TextBox)("tbTable").Text)
+        Raise(table, "OnCellMouseDown", New DataGridViewCellMouseEventArgs(table.Columns("colDelete").Index, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+        Raise(table, "OnCellClick", New DataGridViewCellEventArgs(table.Columns("colDelete").Index, 1))
+        Assert.Equal("{{RB_tab_INV(DATUM(dd.MM.yyyy)[30])}}", C(Of TextBox)("tbTable").Text)
+        Assert.False(C(Of Button)("btnUp").Enabled)
         Raise(C(Of Button)("btnCopyTable"), "OnClick", EventArgs.Empty)
-        Assert.Equal("{{RB_tab_INV(NR)}}", Clipboard.GetText)
+        Assert.Equal("{{RB_tab_INV(DATUM(dd.MM.yyyy)[30])}}", Clipboard.GetText)
     End Sub
     <Fact>
     Public Sub TemplatesAreCreatedRenamedDroppedAndDeleted()

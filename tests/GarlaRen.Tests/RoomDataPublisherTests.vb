@@ -10,7 +10,8 @@ Public Class RoomDataPublisherTests
     Private Const R1 As String = "000117-001-001-001-001", R2 As String = "000117-001-001-001-002", R9 As String = "000117-001-009-001-001"
     Private Const LROOE As String = "GarlaRen.LROOEDataCollector", DRARALIO As String = "GarlaRen.DRARALIODataCollector"
 
-    ' Rows of every publisher for R1 and R2 (and R9 on a floor not in view).
+    ' Rows of every publisher for R1 and R2 (and R9 on a floor not in view); a second unit of R1
+    ' and a second employee at R1's workplace come after R2's rows.
     Private Const Rows As String = "
 INSERT INTO qrr_raum VALUES (1,'" & R1 & "','E.01','RB1'), (2,'" & R2 & "','E.02','RB2');
 INSERT INTO t_fm_version VALUES (1,2,1);
@@ -20,17 +21,17 @@ INSERT INTO applix_assets VALUES ('p123401',NULL,'RZ1','Latitude ','Notebook','R
 INSERT INTO t_inv_quadriga VALUES ('" & R1 & "','Medien','Beamer','SN1'), ('" & R1 & "','Medien','Telefon',''), ('" & R2 & "','Netz','Switch','');
 INSERT INTO t_um_inventar_sap VALUES ('500001','Schreibtisch','" & R1 & "'), ('500002','Drehstuhl','" & R1 & "'), ('500003','Regal ','" & R2 & "'), ('500009','Tresor','" & R9 & "');
 INSERT INTO pitfm.rkv_oe VALUES (1,'Personal'), (2,'Technik');
-INSERT INTO pitfm.rkv_raeume VALUES ('" & R1 & "',1,'7.1','Büro','Büro','Einzel'), ('" & R2 & "',2,'9.1','Lager','Lager','Material');
+INSERT INTO pitfm.rkv_raeume VALUES ('" & R1 & "',1,'7.1','Büro','Büro','Einzel'), ('" & R2 & "',2,'9.1','Lager','Lager','Material'), ('" & R1 & "',2,'7.1','Büro','Büro','Einzel');
 INSERT INTO t_kosten VALUES (10,'Verwaltung'), (11,'Technik');
 INSERT INTO wave.map_oe_kst VALUES (10,100), (11,110);
 INSERT INTO wave.rkv_kst VALUES (100,'4711','Zentrale','M1',5), (110,'4720','Haustechnik','M2',6);
 INSERT INTO wave.rkv_abteilungen VALUES (5,'Verwaltung','AV'), (6,'Technik','AT');
 INSERT INTO t_fm_belegkosten VALUES (1,10,'" & R1 & "',100), (1,10,'" & R2 & "',30), (1,10,'" & R2 & "',20), (1,11,'" & R2 & "',50);
-INSERT INTO t_pvadw_remedy_mitarbeiter VALUES ('PC1','ABC1234'), ('PC2','ABC2345');
-INSERT INTO t_pvadw_remedy VALUES ('B1','PC1','S1',' Latitude ','Notebook','',''), ('B2','PC2','S2','M70','PC','','');
-INSERT INTO t_telvz_vwmitarbeitererw VALUES ('0001234','Erika','Muster','11'), ('0002345','Max','Muster','12');
-INSERT INTO t_fm_beleg_apklappen_zuweisung VALUES ('11','" & R1 & "-AP01'), ('12','" & R2 & "-AP01');
-INSERT INTO t_items_point VALUES ('" & R1 & "-AP01',NULL,196), ('" & R2 & "-AP01',NULL,196);"
+INSERT INTO t_pvadw_remedy_mitarbeiter VALUES ('PC1','ABC1234'), ('PC2','ABC2345'), ('PC4','ABC4567'), ('PC9','ABC9999');
+INSERT INTO t_pvadw_remedy VALUES ('B1','PC1','S1',' Latitude ','Notebook','',''), ('B2','PC2','S2','M70','PC','',''), ('B4','PC4','S4','T14','Notebook','',''), ('B9','PC9','S9','M90','PC','','');
+INSERT INTO t_telvz_vwmitarbeitererw VALUES ('0001234','Erika','Muster','11'), ('0002345','Max','Muster','12'), ('0004567','Zoe','Muster','11'), ('0009999','Ida','Muster','19');
+INSERT INTO t_fm_beleg_apklappen_zuweisung VALUES ('11','" & R1 & "-AP01'), ('12','" & R2 & "-AP01'), ('19','" & R9 & "-AP01');
+INSERT INTO t_items_point VALUES ('" & R1 & "-AP01',NULL,196), ('" & R2 & "-AP01',NULL,196), ('" & R9 & "-AP01',NULL,196);"
 
     Private m_Ext As GarlaRen.GenericExtensions
     Private m_Doc As ISH.XMLStructure.XMLDocument.XMLDoc
@@ -105,9 +106,13 @@ INSERT INTO t_items_point VALUES ('" & R1 & "-AP01',NULL,196), ('" & R2 & "-AP01
     <Fact>
     Public Sub PitFMPublishesTheLinkedServerRooms()
         Open({"PitFMOE:r"}, "RKVView.GenericExtensions.PublishPitFM = true")
-        Assert.Equal({"PitFM_OE_0=Personal|Organisationseinheit|PitFM Organisationseinheiten", "PitFM_DINNr_0=7.1|DIN13080 Nummer|Flächenutzung",
-                      "PitFM_DINName_0=Büro|DIN13080 Name|Flächenutzung", "PitFM_RKat_0=Büro|Raum Kategorie|Flächenutzung",
-                      "PitFM_RKatUnter_0=Einzel|Raum Kategorie Unterteilung|Flächenutzung"}, Pub(LROOE, R1))
+        ' R1's two units, whose rows came apart, in one set
+        Assert.Equal({"PitFM_DINName_0=Büro|DIN13080 Name|Flächenutzung", "PitFM_DINName_1=Büro|DIN13080 Name|Flächenutzung",
+                      "PitFM_DINNr_0=7.1|DIN13080 Nummer|Flächenutzung", "PitFM_DINNr_1=7.1|DIN13080 Nummer|Flächenutzung",
+                      "PitFM_RKatUnter_0=Einzel|Raum Kategorie Unterteilung|Flächenutzung", "PitFM_RKatUnter_1=Einzel|Raum Kategorie Unterteilung|Flächenutzung",
+                      "PitFM_RKat_0=Büro|Raum Kategorie|Flächenutzung", "PitFM_RKat_1=Büro|Raum Kategorie|Flächenutzung"},
+                     Pub(LROOE, R1).Where(Function(s) Not s.StartsWith("PitFM_OE_")).OrderBy(Function(s) s, StringComparer.Ordinal))
+        Assert.Equal({"Personal", "Technik"}, Pub(LROOE, R1).Where(Function(s) s.StartsWith("PitFM_OE_")).Select(Function(s) s.Split("="c, "|"c)(1)).OrderBy(Function(s) s))
         Assert.Contains("PitFM_OE_0=Technik|Organisationseinheit|PitFM Organisationseinheiten", Pub(LROOE, R2))
     End Sub
 
@@ -140,8 +145,11 @@ INSERT INTO t_items_point VALUES ('" & R1 & "-AP01',NULL,196), ('" & R2 & "-AP01
     <Fact>
     Public Sub RemedyPublishesDevicesPerWorkplace()
         Open({"SAPInventar:r"}, "RKVView.GenericExtensions.PublishREMEDY = true")
-        Assert.Equal({"REMEDYDesc_Notebook_0=Notebook - Latitude (PC1)|Inventar|Remedy Daten", "REMEDYNode=PC1|Node|Remedy Daten"}, Pub(DRARALIO, R1 & "-AP01"))
+        ' R1's workplace with the devices of both its employees; none on floors not in view
+        Assert.Equal({"REMEDYDesc_Notebook_0=Notebook - Latitude (PC1)|Inventar|Remedy Daten", "REMEDYNode=PC1|Node|Remedy Daten",
+                      "REMEDYDesc_Notebook_1=Notebook - T14 (PC4)|Inventar|Remedy Daten"}, Pub(DRARALIO, R1 & "-AP01"))
         Assert.Equal({"REMEDYDesc_PC_0=PC - M70 (PC2)|Inventar|Remedy Daten", "REMEDYNode=PC2|Node|Remedy Daten"}, Pub(DRARALIO, R2 & "-AP01"))
+        Assert.Empty(Pub(DRARALIO, R9 & "-AP01"))
     End Sub
 
     <Fact>

@@ -82,6 +82,7 @@ INSERT INTO lag.tb_cafm_raum VALUES ('1','Teppich','Einzelbüro');"
         Dim lag As GarlaRen.LAGRaumdatenSearchProvider = GarlaRen.LAGRaumdatenSearchProvider.Instance
         Assert.Equal({"E.01|Teppich|Nord|Haupthaus|Gehe zu Raum>" & R1, "E.02||Nord|Haupthaus|Gehe zu Raum>" & R2}, Search(lag, "raum_schl,RAUM_BODENBELAG_TEXT,LiegBez,ObjBez").OrderBy(Function(s) s))
         Assert.Equal({"E.01|Gehe zu Raum>" & R1}, Search(lag, "raum_schl", "NUTZUNG=Bü*"))
+        Assert.Equal({"E.01|Gehe zu Raum>" & R1}, Search(lag, "raum_schl", "RBNR=RB1"))
         ' the quick search: an RKV id pattern names the parameter to search with
         Assert.Equal("RKVID", lag.SearchStringMatchesSearchPattern("000117-001-*2").Key)
         Assert.Equal({"E.02|Gehe zu Raum>" & R2}, Search(lag, "raum_schl", "RKVID=000117-001-*2"))

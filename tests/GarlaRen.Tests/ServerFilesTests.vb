@@ -192,10 +192,21 @@ Public Class ServerFilesTests
         Assert.Equal({"Grundriss"}, Grid("Unterkategorie").PropertyDescriptor.Converter.GetStandardValues().Cast(Of String))
         Edit("Datum Erinnerung", "31.12.2026")
 
-        Assert.Equal("Mietvertrag neu|Neu|Grundriss|Pläne|1", Value("SELECT label, tooltip, words, categories, uid FROM ixdoc WHERE id = 2"))
+        Assert.Equal("Mietvertrag neu|Neu|Grundriss|Pläne|2", Value("SELECT label, tooltip, words, categories, uid FROM ixdoc WHERE id = 2"))
         Assert.Equal("2|3|31.12.2026", Value("SELECT categoryid, wid, datum_erinnerung FROM t_doc_ext WHERE docid = 2"))
         Assert.Equal("Büro AZ: AZ1 Kurzinfo: Neu|2026-12-31|test@example.org", Value("SELECT text, to_char(datum, 'YYYY-MM-DD'), mail FROM rkvview.t_termine WHERE zu_id = 2"))
         Assert.Contains("Verträge:Mietvertrag neu", Shown())
+    End Sub
+
+    <Fact>
+    Public Sub EditOfALinkWithoutExtendedInfoIsSaved()
+        Start("rw")
+        ' Foto has no T_DOC_EXT row: no category id, description or AZ
+        SelectLink("Foto")
+        Assert.NotNull(Grid("Unterkategorie").PropertyDescriptor.Converter.GetStandardValues())
+        Edit("Kurzinfo", "Neu")
+        Assert.Equal("Neu|Fotos|1", Value("SELECT tooltip, categories, uid FROM ixdoc WHERE id = 3"))
+        Assert.Equal("Foto Kurzinfo: Neu", Value("SELECT text FROM rkvview.t_termine WHERE zu_id = 3"))
     End Sub
 
     <Fact>
@@ -218,7 +229,10 @@ Public Class ServerFilesTests
         click()
         Assert.Equal(New Size(30, 20), preview.Image.Size)
         SelectLink("Foto")
-        click()
+        ' another program holds the file open and lets others only read it
+        Using IO.File.Open(IO.Path.Combine(TestEnv.Dir, "Foto.jpg"), IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            click()
+        End Using
         Assert.Equal(New Size(500, 250), preview.Image.Size)
 
         GetType(Control).GetMethod("OnDoubleClick", Any).Invoke(lst, {EventArgs.Empty})
@@ -230,15 +244,16 @@ Public Class ServerFilesTests
         Assert.Equal(IO.Path.Combine(TestEnv.Dir, "Foto.jpg"), IO.File.ReadAllText(opened).Trim)
     End Sub
 
-    ''' <summary>After a start with these rights: delete enabled, Bezeichnung editable, add enabled (for Mietvertrag of user 2).</summary>
+    ''' <summary>After a start with these rights: delete enabled, the fields editable (all or none), add enabled (for Mietvertrag of user 2).</summary>
     Private Function Allowed(ByVal rights As String, ByVal sql As String) As Boolean()
         Start(rights, sql)
         SelectLink("Mietvertrag")
-        Return {Ctl(Of Button)("cmdDelete").Enabled, Not Grid("Bezeichnung").PropertyDescriptor.IsReadOnly, Ctl(Of Button)("cmdAddLink").Enabled}
+        Dim editable As Boolean = {"Bezeichnung", "Kurzinfo", "Kategorie", "Unterkategorie", "Beschreibung", "Aktenzeichen", "Datum Ende"}.Select(Function(l) Not Grid(l).PropertyDescriptor.IsReadOnly).Distinct.Single
+        Return {Ctl(Of Button)("cmdDelete").Enabled, editable, Ctl(Of Button)("cmdAddLink").Enabled}
     End Function
 
     <Fact>
-    Public Sub DeleteAndLabelFollowGroupLevelOwnerAndWrite()
+    Public Sub DeleteAndEditFollowGroupLevelOwnerAndWrite()
         Assert.Equal({True, True, True}, Allowed("rw", ""))
         Assert.Equal({False, False, True}, Allowed("rw", "UPDATE rkvview.t_rights SET group_level = 500"))
         Assert.Equal({True, True, True}, Allowed("rw", "UPDATE rkvview.t_rights SET group_level = 500; UPDATE ixdoc SET uid = 1"))

@@ -1,6 +1,7 @@
 ' The host start: GenericExtensions as the host creates it, the main menu announced, the
 ' settings menu holding what the user's rights allow.
 Imports ISH.PlugInLib
+Imports ISH.PlugInLib.Infrastructure
 
 Public Class StartTests
 
@@ -19,15 +20,20 @@ Public Class StartTests
 
     <Fact>
     Public Sub SettingsMenuFollowsTheUsersRights()
-        TestEnv.Reset({"SystemMeldungen:rw", "ReportDesigner:rw"})
+        TestEnv.Reset({"SystemMeldungen:rw", "ReportDesigner:rw", "RaumbuchBericht:r", "VELDALIX_Raumliste_Inventarvergleich:rw"})
         Texts()
         TestEnv.StartGenericExtensions()
         Dim menu As MenuStrip = TestEnv.AnnounceMainMenu()
+        ' a second announcement adds nothing
+        PlugInManager.Instance.RegisterExtensionPoint(ExtensionPoints.RKVView_MainMenu, menu)
 
         Dim entries As String() = SettingsEntries(menu)
+        Assert.Equal(entries.Distinct, entries)
         Assert.Contains("Systemmeldungen verwalten", entries)
         Assert.Contains("Systemmeldungen anzeigen", entries)
         Assert.Contains("Reportdesigner", entries)
+        Assert.Contains("Raumbuch Bericht", entries)
+        Assert.Contains(entries, Function(t) t.EndsWith("mnuVELDALIXInventarVergl"))
         Dim settings = menu.Items.OfType(Of ToolStripMenuItem).First(Function(i) i.Text = "Einstellungen")
         Assert.Equal(menu.Items.IndexOfKey("AnsichtToolStripMenuItem") + 1, menu.Items.IndexOf(settings))
     End Sub
@@ -41,6 +47,9 @@ Public Class StartTests
         Assert.DoesNotContain("Systemmeldungen verwalten", entries)
         Assert.Contains("Systemmeldungen anzeigen", entries)
         Assert.DoesNotContain("Reportdesigner", entries)
+        ' without read on the Raumbuch report and read and write on the inventory comparison
+        Assert.DoesNotContain("Raumbuch Bericht", entries)
+        Assert.DoesNotContain(entries, Function(t) t.Contains("VELDALIX"))
     End Sub
 
 End Class

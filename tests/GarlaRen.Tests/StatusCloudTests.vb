@@ -67,7 +67,7 @@ Public Class StatusCloudTests
 
     <Fact>
     Public Sub SettingsMenuTextsComeInTheSetLanguage()
-        TestEnv.Reset({}, "RKVView.Core.Language = en-GB")
+        TestEnv.Reset({"VELDALIX_Raumliste_Inventarvergleich:rw"}, "RKVView.Core.Language = en-GB")
         Text("ToolStripMenuItem$mnuSettings", "en-GB", "Settings")
         Text("ToolStripDropDownItem$mnuVELDALIXRaumliste", "en-GB", "Export room list")
         Text("ToolStripDropDownItem$mnuVELDALIXInventarVergl", "en-GB", "Compare inventory")
@@ -95,6 +95,9 @@ Public Class StatusCloudTests
                               End Sub, True)
         Assert.Equal("anna", CloudServices.CloudServices.CurrentUser.UserName)
         Assert.DoesNotContain("anna", IO.File.ReadAllText(CloudConfig))
+        ' the fixed password and salt in the code do not open the file
+        Dim fixedKey = Function(n As String) CStr(GetType(GarlaRen.GenericExtensions).GetField(n, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing))
+        Assert.Equal("", ISH.Crypto.AESCrypto.DecryptByPassword(IO.File.ReadAllText(CloudConfig), fixedKey("CryptoPwd"), fixedKey("CryptoSalt")))
 
         ' the dialog comes preset with the current login; Cancel changes nothing
         Dim preset As String = Nothing
