@@ -263,10 +263,9 @@ Public Class GenericExtensions
                 decryptedpwd = s
             End If
             ' The decrypted text holds URL, user name and password separated by ";", in the order
-            ' SaveCloudService writes them; the password, the last part, may itself hold ";".
-            ' Fewer than three parts throws IndexOutOfRangeException, which is not caught here and
-            ' fails the constructor.
-            Dim sarr() As String = decryptedpwd.Split(New Char() {";"c}, 3)
+            ' SaveCloudService writes them. Fewer than three parts throws
+            ' IndexOutOfRangeException, which is not caught here and fails the constructor.
+            Dim sarr() As String = decryptedpwd.Split(";")
             CloudServices.CloudServices.Register(sarr(0), sarr(1), sarr(2))
         End If
 

@@ -1391,6 +1391,9 @@ Public Class ucReportDesigner
         'remove Row
         If e.ColumnIndex = CType(sender, DataGridView).Columns("colDelete").Index Then
             CType(sender, DataGridView).Rows.RemoveAt(e.RowIndex)
+            ' The current row stays inside the grid, so that Up and Down move an existing row.
+            If m_ExcelCurrentRowDict.ContainsKey(CType(sender, DataGridView)) Then m_ExcelCurrentRowDict(CType(sender, DataGridView)) = Math.Min(m_ExcelCurrentRowDict(CType(sender, DataGridView)), CType(sender, DataGridView).Rows.Count - 1)
+            EnableExcelSortButtons(CType(sender, DataGridView))
         End If
     End Sub
 

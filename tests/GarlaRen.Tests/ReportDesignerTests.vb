@@ -222,6 +222,11 @@ Public Class ReportDesignerTests
             Assert.Equal({"NUTZUNG", "Nutzung"}, ws("Flächen").Cells("A1:A2").Select(Function(c) c.Text))
             Assert.Equal("bleibt", ws("Fremd").Cells("A1").Text)
         End Using
+        ' the picked last row deleted, Up moves the row that is last now
+        Raise(grid, "OnCellMouseDown", New DataGridViewCellMouseEventArgs(grid.Columns("colDelete").Index, 2, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+        Raise(grid, "OnCellClick", New DataGridViewCellEventArgs(grid.Columns("colDelete").Index, 2))
+        Raise(tabs.TabPages(0).Controls.OfType(Of Button).Single(Function(b) CInt(b.Tag) = -1), "OnClick", EventArgs.Empty)
+        Assert.Equal({"FLAECHE", "RAUM"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colExcelColumnName").Value)))
 
         ' a .xltx shows the read-only hint; "new" writes one sheet per data set node
         C(Of TreeView)("tvTemplates").SelectedNode = C(Of TreeView)("tvTemplates").Nodes("RB_Vorlage.xltx")
