@@ -255,17 +255,14 @@ Public Class Wave_OE
                     m_PublishedRoomRkvIds.Add(rkvOEGroup.rkv_id)
                     PlugInManager.PublishInformation("GarlaRen.LROOEDataCollector", ProvidedName, rkvOEGroup.rkv_id, props)
                 Next
-
-                'Notify changing Load handlers on publishing of new properties
-                PlugInManager.PublishInformation("Eigenschaftenfärbung", ProvidedName, Nothing, Nothing)
-                ' The key Nothing is a general notice that the coloring and labeling plugins
-                ' should reload the newly published properties.
-                PlugInManager.PublishInformation("Beschriften", ProvidedName, Nothing, Nothing)
-            Else
-                ' Nothing new is published; the plugins still reload after the withdrawal above.
-                PlugInManager.PublishInformation("Eigenschaftenfärbung", ProvidedName, Nothing, Nothing)
-                PlugInManager.PublishInformation("Beschriften", ProvidedName, Nothing, Nothing)
             End If
+
+            'Notify changing Load handlers on publishing of new properties
+            PlugInManager.PublishInformation("Eigenschaftenfärbung", ProvidedName, Nothing, Nothing)
+            ' The key Nothing is a general notice that the coloring and labeling plugins
+            ' should reload the newly published and withdrawn properties, also when nothing new
+            ' was published.
+            PlugInManager.PublishInformation("Beschriften", ProvidedName, Nothing, Nothing)
         Catch ex As Exception
             ' Errors are only logged; rooms published before the failure stay published and
             ' recorded for the next withdrawal.
