@@ -48,11 +48,6 @@ Public Class ucServerFiles
     ''' "all elements" query filters on this pair.
     ''' </summary>
     Private Const DocCatId As Integer = 1950 'ProvidedName "Dokumentenserver"
-    ''' <summary>
-    ''' Besides being the subcategory ID, this constant sets the size of the parameter arrays in
-    ''' AddLink and the two extended-info methods. It is also the ID prefix length in
-    ''' GetLiegObjRootFolder. Changing it changes all of these.
-    ''' </summary>
     Private Const DocWID As Integer = 10
     ''' <summary>
     ''' Holds the first six characters of the first floor ID, set in XMLDocChanged. It stays empty
@@ -223,8 +218,6 @@ Public Class ucServerFiles
             myDic.Add(keyCurrentPlan, My.Resources.Resources.strCurrentPlan)
             myDic.Add(keyAllElements, My.Resources.Resources.strAllElements)
 
-            Dim dic2 As New SortedDictionary(Of String, String)
-
             For Each baseElement As ISHGBase In Elements
 
                 Dim strID As String = IdFromBase(baseElement)
@@ -319,13 +312,12 @@ Public Class ucServerFiles
 
         If lstItems.SelectedItems.Count = 1 Then
 
-            Dim Ds As New ISHTypeDescriptor
             Dim row As DataRow = CType(lstItems.SelectedItems.Item(0).Tag, DataRow)
 
             Dim strEigensch As String = "Eigenschaften"
             Dim strErweiterteEigensch As String = "Erweiterte Eigenschaften"
 
-            Dim LabelReadOnly As Boolean = True
+            Dim ItemReadOnly As Boolean = True
             ' And binds tighter than OrElse. A GroupLevel of 500 or more may edit only rows whose
             ' UID is the current user. A GroupLevel of 100 or less may edit any row. Levels 101 to
             ' 499 may edit none. All of these also need AllowWrite. m_UID stays 0 when no user is
@@ -335,7 +327,7 @@ Public Class ucServerFiles
                 ' This check sets the delete button and whether the editable fields below are
                 ' read-only.
                 cmdDelete.Enabled = True
-                LabelReadOnly = False
+                ItemReadOnly = False
             Else
                 cmdDelete.Enabled = False
             End If
@@ -350,12 +342,12 @@ Public Class ucServerFiles
                 ' and an empty key, like this one, is ignored.
                 .ItemSet(0).Add("ID", row, "ID", True, strEigensch, "Dokumenten ID zur eindeutigen Identifikation.", True, "")
                 .ItemSet(0).Add("Name", row, "Name", True, strEigensch, "Name der Verknüpfung.", True, "Name")
-                .ItemSet(0).Add("Bezeichnung", row, "Label", LabelReadOnly, strEigensch, "Benennung der Verknüpfung.", True, "Label")
-                .ItemSet(0).Add("Kurzinfo", row, "Tooltip", LabelReadOnly, strEigensch, "Kurzinfo zur Beschreibung. (Tooltip)", True, "Tooltip")
+                .ItemSet(0).Add("Bezeichnung", row, "Label", ItemReadOnly, strEigensch, "Benennung der Verknüpfung.", True, "Label")
+                .ItemSet(0).Add("Kurzinfo", row, "Tooltip", ItemReadOnly, strEigensch, "Kurzinfo zur Beschreibung. (Tooltip)", True, "Tooltip")
 
                 'Kategorie+WordID als Liste befüllen
                 Dim dt As DataTable = m_ds.RunQuery("SELECT Convert(nvarchar,CategoryId) as CategoryId,Category FROM T_DOC_CAT ORDER BY Category")
-                Dim propCatID As New CustomProperty("Kategorie", strEigensch, "", dt, "Category", "CategoryId", LabelReadOnly, "CategoryId")
+                Dim propCatID As New CustomProperty("Kategorie", strEigensch, "", dt, "Category", "CategoryId", ItemReadOnly, "CategoryId")
                 propCatID.SelectedValue = row("CategoryId")
                 propCatID.Value = row("Category")
                 .ItemSet(0).Add(propCatID)
@@ -363,25 +355,25 @@ Public Class ucServerFiles
                 ' Offers only the subcategories of the row's current category. After a category
                 ' change, the grid is rebuilt so this list follows.
                 dt = m_ds.RunQuery("SELECT WID,Word FROM T_DOC_WORDTOCAT WHERE CategoryID=@catid ORDER BY WORD", {m_ds.GetNewParameter("catid", row("CategoryId"))})
-                Dim propWordID As New CustomProperty("Unterkategorie", strEigensch, "", dt, "Word", "WID", LabelReadOnly, "WID")
+                Dim propWordID As New CustomProperty("Unterkategorie", strEigensch, "", dt, "Word", "WID", ItemReadOnly, "WID")
                 propWordID.SelectedValue = row("WId")
                 propWordID.Value = row("Word")
                 .ItemSet(0).Add(propWordID)
 
-                Dim Prop As Integer = .ItemSet(0).Add("Beschreibung", row, "Bezeichnung", LabelReadOnly, strErweiterteEigensch, "Zusatzbeschreibung.", True, "Bezeichnung")
+                Dim Prop As Integer = .ItemSet(0).Add("Beschreibung", row, "Bezeichnung", ItemReadOnly, strErweiterteEigensch, "Zusatzbeschreibung.", True, "Bezeichnung")
                 .ItemSet(0)(Prop).CustomEditor = New LongTextEditorClass
-                .ItemSet(0).Add("Aktenzeichen", row, "AZ", LabelReadOnly, strErweiterteEigensch, "Aktenzeichen für Dokumente.", True, "AZ")
+                .ItemSet(0).Add("Aktenzeichen", row, "AZ", ItemReadOnly, strErweiterteEigensch, "Aktenzeichen für Dokumente.", True, "AZ")
 
-                Prop = .ItemSet(0).Add("Datum Abschluß", row("Datum_Vertrag").ToString, LabelReadOnly, strErweiterteEigensch, "Abschlußdatum der Dokumente.", True, "datum_vertrag")
+                Prop = .ItemSet(0).Add("Datum Abschluß", row("Datum_Vertrag").ToString, ItemReadOnly, strErweiterteEigensch, "Abschlußdatum der Dokumente.", True, "datum_vertrag")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
-                Prop = .ItemSet(0).Add("Datum Beginn", row("Datum_Beginn"), LabelReadOnly, strErweiterteEigensch, "Gültig ab diesem Datum.", True, "datum_beginn")
+                Prop = .ItemSet(0).Add("Datum Beginn", row("Datum_Beginn"), ItemReadOnly, strErweiterteEigensch, "Gültig ab diesem Datum.", True, "datum_beginn")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
-                Prop = .ItemSet(0).Add("Datum Ende", row("Datum_Ende"), LabelReadOnly, strErweiterteEigensch, "Abgelaufen ab diesem Datum.", True, "datum_ende")
+                Prop = .ItemSet(0).Add("Datum Ende", row("Datum_Ende"), ItemReadOnly, strErweiterteEigensch, "Abgelaufen ab diesem Datum.", True, "datum_ende")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
-                Prop = .ItemSet(0).Add("Datum Erinnerung", row("Datum_Erinnerung"), LabelReadOnly, strErweiterteEigensch, "Erinnerungsdatum - Erinnerung wird per E-Mail gesendet.", True, "datum_erinnerung")
+                Prop = .ItemSet(0).Add("Datum Erinnerung", row("Datum_Erinnerung"), ItemReadOnly, strErweiterteEigensch, "Erinnerungsdatum - Erinnerung wird per E-Mail gesendet.", True, "datum_erinnerung")
                 .ItemSet(0)(Prop).CustomEditor = New DateTypeEditor
 
 
@@ -630,7 +622,7 @@ Public Class ucServerFiles
                     If FI Is Nothing Then
                         Return -1
                     Else
-                        Dim myPars(DocWID - 1) As DbParameter
+                        Dim myPars(9) As DbParameter
                         Dim strSQL As String = "INSERT INTO ixDoc (ObjId,RKV,RKVID,Name,Label,ToolTip,Path,Ext,Type,Words,Categories,UId,ContextId) " & vbCrLf
                         strSQL &= "VALUES (126,@type,@rkvid,@name,@label,@tooltip,@path,@ext,'A',@words,@categories,@uid,0)"
                         myPars(0) = m_ds.GetNewParameter("type", Type)
@@ -681,7 +673,7 @@ Public Class ucServerFiles
                                          ByVal Bezeichnung As String, ByVal AZ As String, ByVal Datum_Vertrag As Date?, ByVal Datum_Beginn As Date?,
                                          ByVal Datum_Ende As Date?, ByVal Datum_Erinnerung As Date?) As Boolean
         Try
-            Dim myPars(DocWID - 1) As DbParameter
+            Dim myPars(9) As DbParameter
             myPars(0) = m_ds.GetNewParameter("catid", CatID)
             myPars(1) = m_ds.GetNewParameter("wid", WID)
             myPars(2) = m_ds.GetNewParameter("rkvid", RKVId)
@@ -727,9 +719,7 @@ Public Class ucServerFiles
     Public Function UpdateExtendedLinkInfo(ByVal DocId As Integer, ByVal CatID As Object, ByVal WID As Object, ByVal Bezeichnung As String, ByVal AZ As String,
                                            Datum_Vertrag As String, Datum_Beginn As String, Datum_Ende As String, Datum_Erinnerung As String) As Boolean
         Try
-            ' DocWID - 2 gives an upper bound of 8, so there are nine slots. These are the nine
-            ' parameters filled below, so this size depends on DocWID staying 10.
-            Dim myPars(DocWID - 2) As DbParameter
+            Dim myPars(8) As DbParameter
             myPars(0) = m_ds.GetNewParameter("catid", CatID)
             myPars(1) = m_ds.GetNewParameter("wid", WID)
             myPars(2) = m_ds.GetNewParameter("bezeichnung", Bezeichnung)
@@ -849,8 +839,8 @@ Public Class ucServerFiles
 
         Dim strRootFolder As String = m_PlugInManager.QueryInformation(LiegObjId.Substring(0, 6), "FMS Baum", "ServerFiles")
 
-        If strRootFolder = String.Empty AndAlso LiegObjId.Length >= DocWID Then
-            strRootFolder = m_PlugInManager.QueryInformation(LiegObjId.Substring(0, DocWID), "FMS Baum", "ServerFiles")
+        If strRootFolder = String.Empty AndAlso LiegObjId.Length >= 10 Then
+            strRootFolder = m_PlugInManager.QueryInformation(LiegObjId.Substring(0, 10), "FMS Baum", "ServerFiles")
         End If
         strRootFolder = Path.Combine(strRootFolder, strCatFolder)
 
@@ -954,7 +944,7 @@ Public Class ucServerFiles
 
 
         Try
-            Dim prop As CustomProperty = CType(CType(e.ChangedItem.PropertyDescriptor, CustomProperty.CustomPropertyDescriptor).CustomProperty, CustomProperty)
+            Dim prop As CustomProperty = CType(e.ChangedItem.PropertyDescriptor, CustomProperty.CustomPropertyDescriptor).CustomProperty
             Dim row As DataRow = CType(lstItems.SelectedItems.Item(0).Tag, DataRow)
             Dim NeedRefresh As Boolean = False
 
