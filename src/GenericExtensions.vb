@@ -183,7 +183,6 @@ Public Class GenericExtensions
     Public Sub SelectedGraphElementsChanged(ByVal Elements As ISHHashArrayList) Implements IPlugIn.SelectedGraphElementsChanged
         Try
             Dim RKVIDSStrB As String = ""
-            Dim OESTRKVIDSStrB As String = ""
             For Each ext As IPlugIn In m_Extensions.Values()
                 ext.SelectedGraphElementsChanged(Elements)
             Next
@@ -194,11 +193,6 @@ Public Class GenericExtensions
                 If GrElement.RKVId <> String.Empty Then
                     If GrElement.GewerkID = 0 Or GrElement.GewerkID = 49 Or GrElement.GewerkID = 188 Then
                         RKVIDSStrB &= "'" & GrElement.RKVId & "',"
-                        ' Only ids longer than 14 characters contribute their first 14 characters.
-                        If GrElement.RKVId.Length > 14 Then
-                            OESTRKVIDSStrB &= GrElement.RKVId.Substring(0, 14) & ","
-                        End If
-
                     End If
 
                 End If
@@ -206,7 +200,6 @@ Public Class GenericExtensions
             ' TrimEnd removes the trailing comma. With no matching element the result is an empty
             ' string.
             RKVIDSStrB = RKVIDSStrB.TrimEnd(",")
-            OESTRKVIDSStrB = OESTRKVIDSStrB.TrimEnd(",")
             m_rkvids = RKVIDSStrB
         Catch ex As Exception
         End Try
@@ -280,7 +273,7 @@ Public Class GenericExtensions
     'Provided SecurityPolicy
     Public Const ProvidedName_SysMsg As String = "SystemMeldungen"
     Public Const ProvidedName_ReportDesigner As String = "ReportDesigner"
-    Public Const ProvidedName_RoomListReportt As String = "RaumbuchBericht"
+    Public Const ProvidedName_RoomListReport As String = "RaumbuchBericht"
     Public Const ProvidedName_VELDALIXInventarVergleich As String = "VELDALIX_Raumliste_Inventarvergleich"
 
     Private m_SysMsgReminderForm As FSysMsgReminder
@@ -617,7 +610,7 @@ Public Class GenericExtensions
 
                     End If
                     'Raumbuch-Report
-                    secPolicy = PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy(ProvidedName_RoomListReportt)
+                    secPolicy = PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy(ProvidedName_RoomListReport)
                     If Not m_Extensions.ContainsKey("Report") Then
 
                     End If
@@ -685,9 +678,9 @@ Public Class GenericExtensions
         Try
             If e.Name = "RKVView.MainMenu" Then
                 'Security
-                Dim secPolicy As Secure.Interface.SecurityPolicy = PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy(ProvidedName_RoomListReportt)
-                If Not m_Extensions.ContainsKey(ProvidedName_RoomListReportt) AndAlso secPolicy.AllowRead Then
-                    m_Extensions.Add(ProvidedName_RoomListReportt, New AbstractPlugInUC)
+                Dim secPolicy As Secure.Interface.SecurityPolicy = PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicy(ProvidedName_RoomListReport)
+                If Not m_Extensions.ContainsKey(ProvidedName_RoomListReport) AndAlso secPolicy.AllowRead Then
+                    m_Extensions.Add(ProvidedName_RoomListReport, New AbstractPlugInUC)
 
                     Dim mainMenu = CType(e.ExtensionPoint, MenuStrip)
                     If m_SettingsMenuItem Is Nothing Then
@@ -786,8 +779,6 @@ Public Class GenericExtensions
             If statusBar.Items.ContainsKey("tlblCustomerInfo") Then
                 Dim tlbl As ToolStripLabel = DirectCast(statusBar.Items("tlblCustomerInfo"), ToolStripLabel)
                 Dim t As String = PropertyService.Get(Of String)("RKVView.Costumer", "")
-                ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripLabel$tlblCustomerInfo")
-
                 Dim txt As String = CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripLabel$tlblCustomerInfo"))
                 tlbl.Text = String.Format("{0} {1}", txt, t)
 
@@ -832,8 +823,8 @@ Public Class GenericExtensions
             AddHandler m_report.UpdateReportDataSetEvent, AddressOf UpdateReportDataset
             AddHandler m_report.ReportNameChangedEvent, AddressOf ReportNameChanged
 
-            CType(m_report, System.Windows.Forms.Form).StartPosition = FormStartPosition.CenterScreen
-            CType(m_report, System.Windows.Forms.Form).Show()
+            m_report.StartPosition = FormStartPosition.CenterScreen
+            m_report.Show()
         Catch ex As Exception
             ShowError(GetType(GenericExtensions), ex.Message, ex)
         End Try
@@ -858,20 +849,19 @@ Public Class GenericExtensions
                 ' itself is not changed here.
                 Dim dt As DataTable = e.Data.Copy
                 If e.DataSetName = "FM_LIEG_T_Raumbuch" Then
-                    Dim mylist As New List(Of DataRow)
                     Dim mydic As New Dictionary(Of String, Integer)
-                    Dim imeadRDp As String
+                    Dim countKey As String
 
                     For Each rowd As DataRow In dt.Rows
                         ' This counts rows per Col1 value and room (Col13). For example, one row
                         ' with Col1 "Elektro" and Col13 "R1" gives "Elektro_R1" = 1, and every row
                         ' of room R1 then gets ElektroVisible True. Keys are compared
                         ' case-sensitively, so Col1 must match the prefixes below exactly.
-                        imeadRDp = rowd("Col1").ToString() & "_" & rowd("Col13").ToString()
-                        If mydic.ContainsKey(imeadRDp) = False Then
-                            mydic.Add(imeadRDp, 0)
+                        countKey = rowd("Col1").ToString() & "_" & rowd("Col13").ToString()
+                        If mydic.ContainsKey(countKey) = False Then
+                            mydic.Add(countKey, 0)
                         End If
-                        mydic(imeadRDp) += 1
+                        mydic(countKey) += 1
                     Next
 
                     ' The extra columns are added after counting, so the counting loop sees only
