@@ -596,9 +596,9 @@ Public Class GenericExtensions
 
                         If secPolicy.AllowWrite Then
                             ' Only writers can edit messages; readers can only view them.
-                            m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuSysMeldungverw")), Nothing, AddressOf OnEditSystemMessages)
+                            m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripDropDownItem__mnuSysMeldungverw)), Nothing, AddressOf OnEditSystemMessages)
                         End If
-                        m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuSysMeldunganz")), Nothing, AddressOf OnViewSystemMessages)
+                        m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripDropDownItem__mnuSysMeldunganz)), Nothing, AddressOf OnViewSystemMessages)
 
                     Else
                         Dim dt As DataTable = DBLayerSYSMSG.SelectUserSysMsgFromISH(m_datasource, m_PlugInManager.SecurityProvider.CurrentUser.ID)
@@ -624,7 +624,7 @@ Public Class GenericExtensions
 
     Private Sub RegisterSettingsMenuItem(ByVal mainMenu As MenuStrip)
         If m_SettingsMenuItem Is Nothing Then
-            m_SettingsMenuItem = New ToolStripMenuItem(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripMenuItem$mnuSettings").ToString)
+            m_SettingsMenuItem = New ToolStripMenuItem(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripMenuItem__mnuSettings).ToString)
             ' IndexOfKey returns -1 when no AnsichtToolStripMenuItem exists, so the settings menu
             ' is then inserted at position 0.
             mainMenu.Items.Insert(mainMenu.Items.IndexOfKey("AnsichtToolStripMenuItem") + 1, m_SettingsMenuItem)
@@ -665,7 +665,7 @@ Public Class GenericExtensions
                         m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
                     End If
 
-                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuReportdesigner")), My.Resources.Report, AddressOf OnOpenReportDesigner)
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripDropDownItem__mnuReportdesigner)), My.Resources.Report, AddressOf OnOpenReportDesigner)
 
                 End If
             End If
@@ -691,7 +691,7 @@ Public Class GenericExtensions
                         m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
                     End If
 
-                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuRaumbuchBericht")), My.Resources.Report, AddressOf OnOpenReport)
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripDropDownItem__mnuRaumbuchBericht)), My.Resources.Report, AddressOf OnOpenReport)
                 End If
 
 
@@ -718,8 +718,8 @@ Public Class GenericExtensions
                         m_SettingsMenuItem.DropDownItems.Add(New ToolStripSeparator)
                     End If
 
-                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXRaumliste")), My.Resources.Report, AddressOf OnOpenVELDALIXExport)
-                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripDropDownItem$mnuVELDALIXInventarVergl")), My.Resources.Report, Sub() VELDALIXInventarVergleich())
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripDropDownItem__mnuVELDALIXRaumliste)), My.Resources.Report, AddressOf OnOpenVELDALIXExport)
+                    m_SettingsMenuItem.DropDownItems.Add(CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripDropDownItem__mnuVELDALIXInventarVergl)), My.Resources.Report, Sub() VELDALIXInventarVergleich())
                 End If
 
             End If
@@ -765,7 +765,7 @@ Public Class GenericExtensions
             If statusBar.Items.ContainsKey("tlblUserInfo") Then
                 Dim tlbl As ToolStripLabel = DirectCast(statusBar.Items("tlblUserInfo"), ToolStripLabel)
                 Dim user As Secure.Interface.IUser = PlugInManager.Instance.SecurityProvider.CurrentUser
-                Dim txt As String = CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripLabel$tlblUserInfo"))
+                Dim txt As String = CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripLabel__tlblUserInfo))
                 tlbl.Text = String.Format("{0} {1} ({2})", txt, user.Name, user.ID)
 
             End If
@@ -779,7 +779,7 @@ Public Class GenericExtensions
             If statusBar.Items.ContainsKey("tlblCustomerInfo") Then
                 Dim tlbl As ToolStripLabel = DirectCast(statusBar.Items("tlblCustomerInfo"), ToolStripLabel)
                 Dim t As String = PropertyService.Get(Of String)("RKVView.Costumer", "")
-                Dim txt As String = CStr(ResourceManager.Instance.GetResource("GarlaRen.GenericExtensions.ToolStripLabel$tlblCustomerInfo"))
+                Dim txt As String = CStr(ResourceManager.Instance.GetResource(LocalizationGenericExtension.ToolStripLabel__tlblCustomerInfo))
                 tlbl.Text = String.Format("{0} {1}", txt, t)
 
             End If
