@@ -101,8 +101,7 @@ Public Class InventorySearchProvider
                 End Select
             Next
 
-            Dim SQLWhere As String = ""
-            SQLWhere = GetSQLWhere(Parameter, True, AddressOf m_ds.GetNewParameter).Item1
+            Dim SQLWhere As String = GetSQLWhere(Parameter, True, AddressOf m_ds.GetNewParameter).Item1
             ' The query already ends in "where 1=1", so a non-empty clause can always be
             ' joined with AND.
             If SQLWhere<>String.Empty Then
@@ -128,7 +127,7 @@ Public Class InventorySearchProvider
                         Dim dr As DataRow = dt.Rows(i)
                         Dim erge As New ISH.Search.SearchResultEntryForDataRow(dr)
                         If Not IsDBNull(dr("ixfms_rkvid")) AndAlso dr("ixfms_rkvid").ToString() <> String.Empty Then
-                            erge = New ISH.Search.SearchResultEntryForDataRow(dr, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, 49)})
+                            erge = New ISH.Search.SearchResultEntryForDataRow(dr, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, ISH.Search.RKVElements.Raum)})
                         End If
                         result.InsertResultEntry(erge, 0)
                     End If
@@ -171,8 +170,7 @@ Public Class InventorySearchProvider
                 End Select
             Next
 
-            Dim SQLWhere As String = ""
-            SQLWhere = GetSQLWhere(Parameter, True, AddressOf m_ds.GetNewParameter).Item1
+            Dim SQLWhere As String = GetSQLWhere(Parameter, True, AddressOf m_ds.GetNewParameter).Item1
             If SQLWhere<>String.Empty Then
                 strSQL &= " AND " & SQLWhere & vbCrLf
             End If
@@ -195,8 +193,7 @@ Public Class InventorySearchProvider
                         dt.Rows.RemoveAt(i)
                     Else
                         Dim dr As DataRow = dt.Rows(i)
-                        Dim erge As New ISH.Search.SearchResultEntryForDataRow(dr)
-                        erge = New ISH.Search.SearchResultEntryForDataRow(dr, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, 49)})
+                        Dim erge As New ISH.Search.SearchResultEntryForDataRow(dr, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum (" & dr("Tuersnr") & ")", rkv_id, ISH.Search.RKVElements.Raum)})
                         result.InsertResultEntry(erge, 0)
                     End If
                 End If

@@ -122,19 +122,19 @@ Public Class LAGRaumdatenSearchProvider
 
             For Each r As DataRow In dt.Rows
                 ' Rooms with an empty rkv_id are left out of the result.
-                Dim rkv_mahnh As String = r("rkv_id").ToString()
-                If rkv_mahnh <> String.Empty Then
+                Dim roomKey As String = r("rkv_id").ToString()
+                If roomKey <> String.Empty Then
                     ' The project check uses at most the first 14 characters.
                     ' "??????-???-???-???-???" is checked as "??????-???-???", and shorter ids
                     ' are checked as they are.
-                    If rkv_mahnh.Length >= 14 Then
-                        rkv_mahnh = rkv_mahnh.Substring(0, 14)
+                    If roomKey.Length >= 14 Then
+                        roomKey = roomKey.Substring(0, 14)
                     End If
-                    If Not ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("DataSearch", rkv_mahnh).AllowRead Then
+                    If Not ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend("DataSearch", roomKey).AllowRead Then
                         Continue For
                     End If
 
-                    Dim erge As New ISH.Search.SearchResultEntryForDataRow(r, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum", r("rkv_id"), 49)})
+                    Dim erge As New ISH.Search.SearchResultEntryForDataRow(r, New ISH.Search.IAttachedBase() {New ISH.Search.RKVElement("Gehe zu Raum", r("rkv_id"), ISH.Search.RKVElements.Raum)})
                     erg.AddResultEntry(erge)
                 End If
             Next

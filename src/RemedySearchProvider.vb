@@ -148,14 +148,13 @@ Public Class RemedySearchProvider
 				' A NULL rkv_id turns into an empty string, so that hit gets no workplace link.
 				If dt.Rows(i).Item("rkv_id").ToString <> String.Empty Then sRkvID = CStr(dt.Rows(i).Item("rkv_id"))
 				Dim dr As DataRow = dt.Rows(i)
-				Dim sre As New SearchResultEntryForDataRow(dr)
 				Dim absch As RKVElement = Nothing
 				If sRkvID <> String.Empty Then
 					absch = New RKVElement("Gehe zu Arbeitsplatz (" & dr.Item("rkv_id") & ")", sRkvID, RKVElements.Arbeitsplatz)
 				End If
 				' The attached array always has one slot, holding Nothing when there is no
 				' workplace.
-				sre = New SearchResultEntryForDataRow(dr, New IAttachedBase() {absch})
+				Dim sre As New SearchResultEntryForDataRow(dr, New IAttachedBase() {absch})
 				result.InsertResultEntry(sre, 0)
 			Next
 		End If
