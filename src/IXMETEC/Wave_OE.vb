@@ -139,12 +139,12 @@ Public Class Wave_OE
 
             'Get all publised Rooms and get information
             'RKV_ID zzzzzz-aaa-bbb sollte als roomId übergeben werden. zzzzzz -> RKV_ID, aaa ist LosNr, bbb ist Unternummer des Raumes,
-            'damit eindeutig jeden Raum identifiziert werdeidad kann.
-            Dim roomIdsSQLIn As String = ISH.BLL.Common.ObjectKeyProvider.GetFloorIds_FromROOMs_SQLIn
-            Dim roomIdsArr As String() = ISH.BLL.Common.ObjectKeyProvider.GetFloorIds_FromROOMs_Arr()
+            'damit eindeutig jeden Raum identifiziert werden kann.
+            Dim floorIdsSQLIn As String = ISH.BLL.Common.ObjectKeyProvider.GetFloorIds_FromROOMs_SQLIn
+            Dim floorIdsArr As String() = ISH.BLL.Common.ObjectKeyProvider.GetFloorIds_FromROOMs_Arr()
             ' Without rooms on the shown floors or without read permission nothing new is
             ' published, but the withdrawal above has already happened.
-            If roomIdsSQLIn <> String.Empty AndAlso ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend(ProvidedName, roomIdsArr).AllowRead Then
+            If floorIdsSQLIn <> String.Empty AndAlso ISH.PlugInLib.PlugInManager.Instance.SecurityProvider.GetInheritedSecPolicyProjectDependend(ProvidedName, floorIdsArr).AllowRead Then
 
                 ' The left joins can leave the cost-center and department columns DBNull; ToString
                 ' turns these into empty text in the strings built below.
@@ -161,7 +161,7 @@ Public Class Wave_OE
 & "left join WAVE.RKV_Abteilungen waveabt on wavekst.Abt_ID = waveabt.Abt_ID" & vbNewLine _
 & "--where left(belkst.rkv_id,14) in ('000117-001-100')" & vbNewLine _
 & "where left(belkst.rkv_id,14) in ({0})" & vbNewLine _
-& "order by kst.NAME,wavekst.Kst_Name,waveabt.Abt_Name" & vbNewLine, roomIdsSQLIn)
+& "order by kst.NAME,wavekst.Kst_Name,waveabt.Abt_Name" & vbNewLine, floorIdsSQLIn)
 
                 Dim dt As DataTable = m_ds.RunQuery(SQL)
                 Dim kstCategory As String = "IXMETEC Kostenstellen"
@@ -177,7 +177,7 @@ Public Class Wave_OE
                     Dim abtNames As String = ""
                     Dim abtNamesWProz As String = ""
                     If rkvOEGroup.RowsOE.Count() > 1 Then
-                        'Multiple OE for this Room from Beledigung Raumtypen
+                        'Multiple OE for this Room from Belegung Raumtypen
                         If True Then 'Kostenstelle
                             ' Rows sharing a cost center are merged and their PROZENT summed, e.g.
                             ' rows of 30 and 20 for the same center give one entry at 50%. A
@@ -218,7 +218,7 @@ Public Class Wave_OE
                             abtNamesWProz = abtNamesWProz.TrimEnd(",")
                         End If
                     Else
-                        'Only one OE for this Room from Beledigung Raumtypen
+                        'Only one OE for this Room from Belegung Raumtypen
                         Dim drOE = rkvOEGroup.RowsOE(0)
 
                         ' A single row needs no summing; its PROZENT is shown as stored.
