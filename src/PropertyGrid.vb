@@ -254,7 +254,6 @@ Public Class PropertyGrid
     Sub DrawingChanged2()
         Try
             If XMLDoc.CurrentXMLDoc.GraphDoc IsNot Nothing Then
-                Dim undoredo As ISH.ISH2DEngine.ISHDocuments.ISHGDocument = XMLDoc.CurrentXMLDoc.GraphDoc
                 setSelectButtonState()
             End If
         Catch ex As Exception
@@ -286,7 +285,7 @@ Public Class PropertyGrid
                 ' once. Each object must carry a ISHGraphNode. If one does not, the cast
                 ' throws and is logged, nothing is published, and the objects already handled keep
                 ' the new value.
-                If TypeOf SelectedObject Is ISHTypeDescriptor AndAlso DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects, ArrayList).Count >= 1 Then
+                If TypeOf SelectedObject Is ISHTypeDescriptor AndAlso XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects.Count >= 1 Then
                     Dim Objects As New List(Of ISHGBase)
                     For Each ObjectBase As ISHGBase In XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects
                         Dim TypeDescriptor As ISHTypeDescriptor = DirectCast(ObjectBase.AttachedObjects, ISHGraphNode).ThemeFieldValues
@@ -308,11 +307,10 @@ Public Class PropertyGrid
         Dim selectedObj As Object = Nothing
         ' With no current document, the grid is cleared.
         If XMLDoc.CurrentXMLDoc IsNot Nothing Then
-            If DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects, ArrayList).Count >= 1 Then
+            If XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects.Count >= 1 Then
                 Dim SingleSelect As Integer
                 If m_SelectedObject IsNot Nothing Then
-                    Dim ObjectBase As ISHGBase = TryCast(m_SelectedObject, ISHGBase)
-                    SingleSelect = DirectCast(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects, ArrayList).Count
+                    SingleSelect = XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects.Count
                 End If
                 Select Case SingleSelect
                     Case 1
@@ -321,7 +319,6 @@ Public Class PropertyGrid
                         ' The selected drawing objects are merged into one descriptor. If they
                         ' share no attribute, the first object's attached object is shown as it
                         ' is.
-                        Dim TypeDescriptor As New ISHTypeDescriptor
                         Dim Properties As Dictionary(Of String, ISHTypeDescriptor.cISHProperty) = Me.GetCommonProperties(XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects)
                         If Properties.Count = 0 Then ' kein gemeinsames Attribut
                             selectedObj = XMLDoc.CurrentXMLDoc.GraphDoc.SelectedObjects(0).AttachedObjects
