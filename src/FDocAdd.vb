@@ -32,13 +32,13 @@ Public Class FDocAdd
 
     Private Sub FillCategories()
         Try
-            Dim ladataZs As DataTable = m_ds.RunQuery("SELECT * FROM T_DOC_CAT ORDER BY CATEGORY")
-            If ladataZs IsNot Nothing AndAlso ladataZs.Rows.Count > 0 Then
+            Dim categories As DataTable = m_ds.RunQuery("SELECT * FROM T_DOC_CAT ORDER BY CATEGORY")
+            If categories IsNot Nothing AndAlso categories.Rows.Count > 0 Then
                 cmbKategories.DisplayMember = "CATEGORY"
                 cmbKategories.ValueMember = "CATEGORYID"
                 ' DataSource is set last so the first SelectedValueChanged already sees
                 ' ValueMember and yields the ID rather than a DataRowView.
-                cmbKategories.DataSource = ladataZs
+                cmbKategories.DataSource = categories
             Else
                 ' With no categories, OK can never pass, because SelectedValue stays empty. Query
                 ' errors are swallowed and end the same way.
@@ -50,11 +50,11 @@ Public Class FDocAdd
 
     Private Sub FillWords(ByVal CatId As Integer)
         Try
-            Dim ladataZs As DataTable = m_ds.RunQuery("SELECT * FROM T_DOC_WORDTOCAT WHERE CategoryID=" & CatId & " ORDER BY WORD")
-            If ladataZs IsNot Nothing AndAlso ladataZs.Rows.Count > 0 Then
+            Dim words As DataTable = m_ds.RunQuery("SELECT * FROM T_DOC_WORDTOCAT WHERE CategoryID=" & CatId & " ORDER BY WORD")
+            If words IsNot Nothing AndAlso words.Rows.Count > 0 Then
                 cmbWords.DisplayMember = "Word"
                 cmbWords.ValueMember = "WID"
-                cmbWords.DataSource = ladataZs
+                cmbWords.DataSource = words
                 cmbWords.Enabled = True
             Else
                 cmbWords.DataSource = Nothing
