@@ -533,7 +533,7 @@ Public Class ucReportDesigner
 
     Private Sub CreateTableString()
         Dim tablestring As String = ""
-        ' HasErrors is set only by the WIDTH check in m_WordTable_RowChanged. A non-numeric width
+        ' HasErrors is set only by the WIDTH check in m_WordTable_ColumnChanged. A non-numeric width
         ' replaces the whole string with the error text and also blocks dragging.
         If m_WordTable.HasErrors Then
             tablestring = WORD_TABLE_ERRORTEXT
@@ -567,7 +567,7 @@ Public Class ucReportDesigner
     ''' including FORMAT values set from the context menu. ClearErrors drops all column errors of
     ''' the row, and only WIDTH errors are ever set.
     ''' </summary>
-    Private Sub m_WordTable_RowChanged(sender As Object, e As DataColumnChangeEventArgs) Handles m_WordTable.ColumnChanged
+    Private Sub m_WordTable_ColumnChanged(sender As Object, e As DataColumnChangeEventArgs) Handles m_WordTable.ColumnChanged
         If Not e.Row("WIDTH").ToString = String.Empty Then
             Dim width As String = e.Row("WIDTH").ToString
             Dim test As Integer = 0
@@ -1397,7 +1397,7 @@ Public Class ucReportDesigner
         End If
     End Sub
 
-    Private Sub tvDataSets_MouseDown(sender As Object, e As MouseEventArgs) Handles tvDataSets.MouseMove
+    Private Sub tvDataSets_MouseMove(sender As Object, e As MouseEventArgs) Handles tvDataSets.MouseMove
         ' Starts a dataset drag only in Excel mode, with the left button, and only while that
         ' dataset has no tab yet.
         If e.Button = MouseButtons.Left AndAlso m_SelectedTemplateType.ToLower = TEMPLATETYPE_EXCEL.ToLower AndAlso
