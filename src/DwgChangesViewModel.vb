@@ -73,22 +73,19 @@ Public Class DwgChangesViewModel
 
     Public ReadOnly Property BenutzerValues As DataTable
         Get
-            Dim colName As String = "Ueb_User"
-            Return GetColAuflistung(colName)
+            Return GetColAuflistung("Ueb_User")
         End Get
     End Property
 
     Public ReadOnly Property SourceValues As DataTable
         Get
-            Dim colName As String = "SOURCE"
-            Return GetColAuflistung(colName)
+            Return GetColAuflistung("SOURCE")
         End Get
     End Property
 
     Public ReadOnly Property RKVIDS As DataTable
         Get
-            Dim colName As String = "RKV_ID"
-            Return GetColAuflistung(colName)
+            Return GetColAuflistung("RKV_ID")
 
         End Get
     End Property
