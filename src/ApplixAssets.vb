@@ -348,7 +348,7 @@ Public Class ApplixAssets
                     ' The serial number is appended only when it is present. Example: "Monitor
                     ' (SN123)".
                     If row("Seriennummer").ToString <> String.Empty Then
-                        serNum = " (" & (row("Seriennummer").ToString) & ")"
+                        serNum = " (" & row("Seriennummer").ToString & ")"
                     End If
 
                     allTexts &= row("bezeichnung_1").ToString & serNum & vbNewLine

@@ -962,7 +962,7 @@ Public Class GenericExtensions
             "where ar.GEWERK_ID=49 and END_DATE is null " +
             "order by ar.RKV_ID"
 
-            Dim RKV2021 As DataTable = m_datasource.RunQuery(SQL)
+            Dim areas As DataTable = m_datasource.RunQuery(SQL)
 
             Dim dlgSave As New SaveFileDialog()
             dlgSave.Filter = "RKV Raumlisten (*.rkvdb)|*.rkvdb"
@@ -973,21 +973,21 @@ Public Class GenericExtensions
                 If System.IO.File.Exists(fileName) Then
                     System.IO.File.Delete(fileName)
                 End If
-                If RKV2021 IsNot Nothing AndAlso RKV2021.Rows.Count > 0 Then
+                If areas IsNot Nothing AndAlso areas.Rows.Count > 0 Then
                     Dim b As New System.Text.StringBuilder
                     Dim headline As String = ""
                     ' Columns are tab-separated and each line ends with CR LF. The header holds
                     ' the column names, for example
                     ' "zus3<TAB>RKV_ID<TAB>...<TAB>UPDATE_USER<CR><LF>".
-                    For idy As Integer = 0 To RKV2021.Columns.Count - 1
-                        headline &= RKV2021.Columns(idy).ColumnName & If(idy = RKV2021.Columns.Count - 1, Chr(13) & Chr(10), Chr(9))
+                    For idy As Integer = 0 To areas.Columns.Count - 1
+                        headline &= areas.Columns(idy).ColumnName & If(idy = areas.Columns.Count - 1, Chr(13) & Chr(10), Chr(9))
                     Next
                     b.Append(headline)
 
-                    For Each r As DataRow In RKV2021.Rows
+                    For Each r As DataRow In areas.Rows
                         Dim line As String = ""
-                        For idy As Integer = 0 To RKV2021.Columns.Count - 1
-                            line &= r(RKV2021.Columns(idy)).ToString() & If(idy = RKV2021.Columns.Count - 1, Chr(13) & Chr(10), Chr(9))
+                        For idy As Integer = 0 To areas.Columns.Count - 1
+                            line &= r(areas.Columns(idy)).ToString() & If(idy = areas.Columns.Count - 1, Chr(13) & Chr(10), Chr(9))
                         Next
                         b.Append(line)
 
