@@ -149,23 +149,23 @@ Public Class ucDwgChanges
                 If Filter IsNot String.Empty Then
                     Filter += " AND "
                 End If
-                Filter += "RKV_ID = '" + rkv.ToString.Replace("'", "''") + "'" + vbNewLine
+                Filter += "RKV_ID = '" + rkv.Replace("'", "''") + "'" + vbNewLine
             End If
             ' Benutzer
             If Benutzer.HasValue AndAlso Benutzer <> -1 Then
-                Dim bnutzer As String = CStr(DC.BenutzerValues.Select("ID = " & Benutzer.ToString)(0)("Ueb_User"))
+                Dim userName As String = CStr(DC.BenutzerValues.Select("ID = " & Benutzer.ToString)(0)("Ueb_User"))
                 If Filter IsNot String.Empty Then
                     Filter += " AND "
                 End If
-                Filter += "Ueb_User = '" + bnutzer.ToString.Replace("'", "''") + "'" + vbNewLine
+                Filter += "Ueb_User = '" + userName.Replace("'", "''") + "'" + vbNewLine
             End If
             ' Herkunft
             If Source.HasValue AndAlso Source <> -1 Then
-                Dim sce As String = CStr(DC.SourceValues.Select("ID = " & Source.ToString)(0)("SOURCE"))
+                Dim sourceName As String = CStr(DC.SourceValues.Select("ID = " & Source.ToString)(0)("SOURCE"))
                 If Filter IsNot String.Empty Then
                     Filter += " AND "
                 End If
-                Filter += "SOURCE = '" + sce.ToString.Replace("'", "''") + "'" + vbNewLine
+                Filter += "SOURCE = '" + sourceName.Replace("'", "''") + "'" + vbNewLine
             End If
 
             dvfChanges.ManualFilter = Filter
